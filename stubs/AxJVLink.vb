@@ -1,4 +1,5 @@
-Namespace AxJVDTLabLib
+' PLACEHOLDER: to be replaced by the JV-Link stand-in.
+Namespace Global.AxJVDTLabLib
     Public Class AxJVLink
         Inherits System.Windows.Forms.Control
         Implements System.ComponentModel.ISupportInitialize
@@ -33,17 +34,3 @@ Namespace AxJVDTLabLib
         End Function
     End Class
 End Namespace
-Public Module JVLink_Stluct
-    Public Structure JV_RA_RACE
-    End Structure
-    Public Structure JV_SE_RACE_UMA
-    End Structure
-    Public Structure JV_TK_TOKUUMA
-    End Structure
-End Module
-Public Class clsCodeConv
-    Public FileName As String
-    Public Function GetCodeName(a As String, b As String, c As Integer) As String
-        Return ""
-    End Function
-End Class
