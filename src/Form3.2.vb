@@ -367,7 +367,7 @@ Partial Public Class Form3
                                                         objCodeConv.GetCodeName("2005", strRaceArray(24), "2")
                                                 ' Only the first character of the weight-rule name
                                                 ' is kept, matching the 40-pixel column.
-                                                DataGridView1.Rows(r).Cells(9).Value = Left(objCodeConv.GetCodeName("2008", strRaceArray(26), "1"), 1)
+                                                DataGridView1.Rows(r).Cells(9).Value = Strings.Left(objCodeConv.GetCodeName("2008", strRaceArray(26), "1"), 1)
                                                 DataGridView1.Rows(r).Cells(10).Value = pct
                                                 DataGridView1.Rows(r).Cells(11).Value = strRaceArray(33)
                                                 DataGridView1.Rows(r).Cells(12).Value =
