@@ -268,4 +268,93 @@ Partial Public Class Form3
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The sJVData.db counterpart of ToComtori: takes the first race of RACEs at racecourse codes
+    ''' 01-10 whose name matches sPi and whose date is after imNentuki, adds its grid row, fills
+    ''' fkey and sets srCoun.
+    ''' </summary>
+    Public Sub sComtori()
+        sTori(True)
+    End Sub
+
+    ''' <summary>
+    ''' Same as sComtori but without the racecourse-code filter, as ToTbtori is to ToComtori.
+    ''' </summary>
+    Public Sub sTbtori()
+        sTori(False)
+    End Sub
+
+    Private Sub sTori(jyoOnly As Boolean)
+        Try
+            Using DB As New SQLiteConnection("Data Source=sJVData.db")
+                DB.Open()
+                Using cmd As SQLiteCommand = DB.CreateCommand
+                    cmd.CommandText = "SELECT * FROM RACEs ORDER BY rYear, rMonthDay, rJyoCD, rKaiji, rNichiji, rRaceNum"
+                    Using rd As SQLiteDataReader = cmd.ExecuteReader
+                        While rd.Read
+                            Dim str As String = rd("RACE")
+                            If str.IndexOf("'"c) > -1 Then
+                                str = str.Replace("'", "''")
+                            End If
+                            ' RACEs holds the layout of RACE in JVData.db, so the fields are those
+                            ' that Comtori reads.
+                            Dim strAry() As String = str.Split(","c)
+                            Dim jyoCD As String = rd("rJyoCD")
+                            If strAry(1) <> "9" AndAlso (jyoOnly = False OrElse
+                                {"05", "06", "08", "09", "03", "04", "07", "10", "01", "02"}.Contains(jyoCD)) AndAlso
+                                strAry(11).Trim Like sPi Then
+                                Dim num As Integer
+                                If Integer.TryParse(rd("rYear") & rd("rMonthDay"), num) = False Then
+                                    Emes = "2:snentukiの数値変換エラー"
+                                    Exit Try
+                                End If
+                                If num > imNentuki Then
+                                    Dim sex As String
+                                    Select Case Mid(strAry(25).TrimEnd, 2, 1)
+                                        Case "4"
+                                            sex = "牡牝"
+                                        Case "2"
+                                            sex = "牝"
+                                        Case "3"
+                                            sex = "牡セ"
+                                        Case "1"
+                                            sex = "牡"
+                                        Case "0"
+                                            sex = "なし"
+                                        Case Else
+                                            sex = "er"
+                                    End Select
+                                    DataGridView1.Rows.Add()
+                                    Dim n As Integer = DataGridView1.Rows.Count - 1
+                                    DataGridView1.Rows(n).Cells(0).Value = n + 1
+                                    DataGridView1.Rows(n).Cells(1).Value = strAry(3)
+                                    DataGridView1.Rows(n).Cells(2).Value = strAry(4)
+                                    DataGridView1.Rows(n).Cells(3).Value = strAry(6)
+                                    DataGridView1.Rows(n).Cells(4).Value = objCodeConv.GetCodeName("2001", strAry(5), "3")
+                                    DataGridView1.Rows(n).Cells(5).Value = strAry(7)
+                                    DataGridView1.Rows(n).Cells(6).Value = strAry(11).TrimEnd
+                                    DataGridView1.Rows(n).Cells(7).Value = objCodeConv.GetCodeName("2003", strAry(22), "1")
+                                    DataGridView1.Rows(n).Cells(8).Value = objCodeConv.GetCodeName("2005", strAry(24), "2")
+                                    DataGridView1.Rows(n).Cells(9).Value = Strings.Left(objCodeConv.GetCodeName("2008", strAry(26), "1"), 1)
+                                    DataGridView1.Rows(n).Cells(10).Value = sex
+                                    DataGridView1.Rows(n).Cells(11).Value = strAry(33)
+                                    DataGridView1.Rows(n).Cells(12).Value = objCodeConv.GetCodeName("2009", strAry(35), "2")
+                                    DataGridView1.Rows(n).Cells(13).Value = Mid(str, 15, 21)
+                                    fkey = Mid(str, 15, 21)
+                                    mNentuki = Nothing
+                                    imNentuki = 0
+                                    rCoun = n + 1
+                                    srCoun = True
+                                    Exit While
+                                End If
+                            End If
+                        End While
+                    End Using
+                End Using
+            End Using
+        Catch ex As Exception
+            Emes = ex.Message
+        End Try
+    End Sub
+
 End Class

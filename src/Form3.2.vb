@@ -227,6 +227,28 @@ Partial Public Class Form3
         End Try
     End Sub
 
+    ''' <summary>
+    ''' ボタン有効化: gives back the buttons that Button1, Button7 and Button8 disable at their start.
+    ''' </summary>
+    Private Sub Buttyu()
+        Button1.Enabled = True
+        Button2.Enabled = True
+        Button3.Enabled = True
+        Button4.Enabled = True
+        Button5.Enabled = True
+        Button7.Enabled = True
+        Button8.Enabled = True
+        Button6.Enabled = True
+    End Sub
+
+    Private Sub Button6_Click(sender As Object, e As EventArgs) Handles Button6.Click
+        Dim objSelect As New Form6
+
+        'フォームを表示する
+        objSelect.ShowDialog(Me)
+        objSelect.Dispose()
+    End Sub
+
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
         ComboBox3.SelectedIndex = -1
         TextBox1.Clear()
@@ -367,7 +389,7 @@ Partial Public Class Form3
                                                         objCodeConv.GetCodeName("2005", strRaceArray(24), "2")
                                                 ' Only the first character of the weight-rule name
                                                 ' is kept, matching the 40-pixel column.
-                                                DataGridView1.Rows(r).Cells(9).Value = Left(objCodeConv.GetCodeName("2008", strRaceArray(26), "1"), 1)
+                                                DataGridView1.Rows(r).Cells(9).Value = Strings.Left(objCodeConv.GetCodeName("2008", strRaceArray(26), "1"), 1)
                                                 DataGridView1.Rows(r).Cells(10).Value = pct
                                                 DataGridView1.Rows(r).Cells(11).Value = strRaceArray(33)
                                                 DataGridView1.Rows(r).Cells(12).Value =
