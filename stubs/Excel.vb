@@ -1,8 +1,8 @@
 ' Stands in for Excel, the host program that Form3.Testnow7, Form5.Testnow7 and Form5.Testnow7b
 ' reach through CreateObject("Excel.Application") and late binding. Only the members they call
 ' are here. A book keeps its cells in memory; making the application Visible shows the books the
-' only way it can here: sheet 1 of each open book is written beside the exe as BookN.csv (N = 1,
-' 2, ... in the order the books were added), UTF-8, every value in double quotes.
+' only way it can here: sheet 1 of each open book is written beside the exe as BookN.sheet1.csv
+' (N = 1, 2, ... in the order the books were added), UTF-8, every value in double quotes.
 Namespace Excel
 
     <System.Runtime.InteropServices.ProgId("Excel.Application")>
@@ -19,7 +19,7 @@ Namespace Excel
                 shown = value
                 If Not value Then Return
                 For n As Integer = 1 To Workbooks.Books.Count
-                    Workbooks.Books(n - 1).WorkSheets(1).WriteCsv(IO.Path.Combine(Global.System.Windows.Forms.Application.StartupPath, "Book" & n & ".csv"))
+                    Workbooks.Books(n - 1).WorkSheets(1).WriteCsv(IO.Path.Combine(Global.System.Windows.Forms.Application.StartupPath, "Book" & n & ".sheet1.csv"))
                 Next
             End Set
         End Property
