@@ -3,7 +3,7 @@
 ' a record is Shift-JIS text (code page 932) whose fields follow one another with no gap, in the
 ' order in which SetData below reads them, each with the byte width given there; a record ends
 ' with CR LF. The first 2 bytes name the record (RA race, SE runner, TK special entry).
-' Common head (17 bytes): RecordSpec 2, DataKubun 1, MakeDate Year 4, Month 2, Day 2;
+' Common head (11 bytes): RecordSpec 2, DataKubun 1, MakeDate Year 4, Month 2, Day 2;
 ' race id (16 bytes): Year 4, MonthDay 4, JyoCD 2, Kaiji 2, Nichiji 2, RaceNum 2.
 ' The sample data under stubs/jvdata follows this layout.
 Public Module JVLink_Stluct

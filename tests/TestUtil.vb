@@ -10,7 +10,6 @@ Public Module TestUtil
     Public ReadOnly Dialogs As New List(Of String)
 
     Private SetUpMade As Boolean
-    Private ReadOnly Pending As New List(Of Tuple(Of Type, Action(Of Form)))
 
     ''' <summary>Removes what earlier runs left in the exe folder, so a test starts as on a fresh folder.</summary>
     Public Sub Clean()
@@ -25,11 +24,11 @@ Public Module TestUtil
 
     ''' <summary>
     ''' Runs act on this thread while a timer answers each MessageBox with answer (recording it in
-    ''' Dialogs) and hands each form registered with WhenOpen to its action once it is shown.
+    ''' Dialogs).
     ''' </summary>
     Public Function Run(act As Action, Optional answer As DialogResult = DialogResult.OK) As List(Of String)
         Dialogs.Clear()
-        Using closer As New Timer With {.Interval = 50}, driver As New Timer With {.Interval = 100}
+        Using closer As New Timer With {.Interval = 50}
             AddHandler closer.Tick,
                 Sub()
                     For Each f In Application.OpenForms.Cast(Of Form).ToList()
@@ -40,28 +39,24 @@ Public Module TestUtil
                         End If
                     Next
                 End Sub
-            AddHandler driver.Tick,
-                Sub()
-                    For Each p In Pending.ToList()
-                        Dim f = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.GetType() Is p.Item1 AndAlso x.Visible)
-                        If f IsNot Nothing Then
-                            Pending.Remove(p)
-                            p.Item2.Invoke(f)
-                        End If
-                    Next
-                End Sub
             closer.Start()
-            driver.Start()
             act()
             Application.DoEvents()
         End Using
-        Pending.Clear()
         Return Dialogs
     End Function
 
     ''' <summary>Runs action on the first shown form of type T (one that a handler opens modally).</summary>
     Public Sub WhenOpen(Of T As Form)(action As Action(Of Form))
-        Pending.Add(Tuple.Create(GetType(T), action))
+        Dim poll As New Timer With {.Interval = 100}
+        AddHandler poll.Tick,
+            Sub()
+                Dim f = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(x) x.Visible)
+                If f Is Nothing Then Return
+                poll.Dispose()
+                action(f)
+            End Sub
+        poll.Start()
     End Sub
 
     ''' <summary>A private field or property of obj.</summary>
