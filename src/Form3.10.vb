@@ -241,13 +241,13 @@ Partial Public Class Form3
                                             Dim Uma_Race() As String = sUMA_RACE.Split(","c)
 
                                             ' UMA_RACE is one comma-separated record, and
-                                            ' zero-based fields 58, 43 and 40 feed L3f, Kakutei
-                                            ' and Time. A record with fewer than 59 fields, or a
+                                            ' zero-based fields 58, 43 and 40 feed L3f, Time
+                                            ' and Kakutei. A record with fewer than 59 fields, or a
                                             ' null UMA_RACE, throws and ends the whole run in the
                                             ' Catch before Commit.
                                             Dim sl3fle As String = Uma_Race(58)
-                                            Dim skaku As String = Uma_Race(43)
-                                            Dim stime As String = Uma_Race(40)
+                                            Dim skaku As String = Uma_Race(40)
+                                            Dim stime As String = Uma_Race(43)
 
                                             ' A row whose eight key columns already exist is left
                                             ' untouched. A rerun keeps the first stored values,
