@@ -126,7 +126,8 @@ Public Class Form5Tests
         Kako()
         Dim all = Texts("KakoJyuK.db", "SELECT pJyoCD || ';' || rrNo || ';' || pRACE FROM pUMA_RACEur5")
         Using f = Open5()
-            For rb = 1 To 17
+            For i = 1 To 17
+                Dim rb = i
                 DirectCast(Priv(f, "RadioButton" & rb), RadioButton).Checked = True
                 File.Delete("sKakoJyu.db")
                 CallPrivate(f, "Testnow19")
