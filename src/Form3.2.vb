@@ -227,6 +227,28 @@ Partial Public Class Form3
         End Try
     End Sub
 
+    ''' <summary>
+    ''' ボタン有効化: gives back the buttons that Button1, Button7 and Button8 disable at their start.
+    ''' </summary>
+    Private Sub Buttyu()
+        Button1.Enabled = True
+        Button2.Enabled = True
+        Button3.Enabled = True
+        Button4.Enabled = True
+        Button5.Enabled = True
+        Button7.Enabled = True
+        Button8.Enabled = True
+        Button6.Enabled = True
+    End Sub
+
+    Private Sub Button6_Click(sender As Object, e As EventArgs) Handles Button6.Click
+        Dim objSelect As New Form6
+
+        'フォームを表示する
+        objSelect.ShowDialog(Me)
+        objSelect.Dispose()
+    End Sub
+
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
         ComboBox3.SelectedIndex = -1
         TextBox1.Clear()
