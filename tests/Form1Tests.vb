@@ -79,4 +79,77 @@ Public Class Form1Tests
         Assert.False(File.Exists("ktJVData.db"))
         main.Close()
     End Sub
+
+    <Fact>
+    Public Sub MaintenanceAndCounts()
+        SetUpData()
+        Dim main = StartMain()
+        Assert.Contains("VACUUM: 完了", Run(Sub() Click(main, "Button2")))
+        Run(Sub() Click(main, "Button4"))
+        Assert.Contains("RACE:          24", Text(main))
+        Assert.Contains("UMA_RACE: 151", Text(main))
+        main.Close()
+    End Sub
+
+    <Fact>
+    Public Sub SpecialEntriesAndRunnerListAreMadeAndRemoved()
+        SetUpData()
+        Dim main = StartMain()
+        Assert.Contains("特別登録データ: 完了", Run(Sub() Click(main, "Button5")))
+        Assert.Equal(8L, Scalar("ToJVData.db", "SELECT COUNT(*) FROM Toku"))
+        Assert.True(File.Exists("tlftime.xml"))
+        Run(Sub() Click(main, "Button6"))
+        Assert.False(File.Exists("ToJVData.db") OrElse File.Exists("tlftime.xml"))
+        Assert.Contains("完了: データ取込完了", Run(Sub() Click(main, "Button7")))
+        Assert.Equal(1L, Scalar("sJVData.db", "SELECT COUNT(*) FROM RACEs"))
+        Assert.Equal(6L, Scalar("sJVData.db", "SELECT COUNT(*) FROM UMA_RACEs"))
+        Run(Sub() Click(main, "Button8"))
+        Assert.False(File.Exists("sJVData.db"))
+        main.Close()
+    End Sub
+
+    <Fact>
+    Public Sub OpensRaceChoiceAndPastRaces()
+        Clean()
+        Dim main = StartMain()
+        Dim opened As New List(Of String)
+        WhenOpen(Of this_move.Form3)(Sub(f)
+                                         opened.Add(f.Name)
+                                         f.Close()
+                                     End Sub)
+        Run(Sub() Click(main, "Button3"))
+        WhenOpen(Of this_move.Form5)(Sub(f)
+                                         opened.Add(f.Name)
+                                         f.Close()
+                                     End Sub)
+        Run(Sub() Click(main, "Button9"))
+        Assert.Equal({"Form3", "Form5"}, opened)
+        main.Close()
+    End Sub
+
+    <Fact>
+    Public Sub JVLinkSettingsChooseTheDataFolder()
+        Clean()
+        Dim empty = Path.Combine(Folder, "emptydata")
+        Directory.CreateDirectory(empty)
+        Dim main = StartMain()
+        Dim poll As New Timer With {.Interval = 100}
+        AddHandler poll.Tick,
+            Sub()
+                Dim dlg = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "DialogForm")
+                If dlg Is Nothing Then Return
+                poll.Dispose()
+                Dim owner = dlg.GetType().GetFields(BindingFlags.NonPublic Or BindingFlags.Instance).First(Function(fi) GetType(CommonDialog).IsAssignableFrom(fi.FieldType)).GetValue(dlg)
+                DirectCast(owner, FolderBrowserDialog).SelectedPath = empty
+                dlg.DialogResult = DialogResult.OK
+            End Sub
+        poll.Start()
+        Try
+            Assert.Empty(Run(Sub() Click(main, "mnuConfJV")))
+            Assert.Contains("JVOpen: データは最新です。", Run(Sub() Click(main, "Button7")))
+        Finally
+            File.Delete("JVDataPath.txt")
+        End Try
+        main.Close()
+    End Sub
 End Class
