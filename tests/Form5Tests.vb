@@ -98,6 +98,10 @@ Public Class Form5Tests
             Dim grid = DirectCast(DirectCast(Priv(f, "DataGridView1"), DataGridView).DataSource, System.Data.DataTable)
             Assert.True(grid.Rows.Count > 0)
             Assert.Equal(withPiKind, grid.Columns.Contains("Pi競争種"))
+            ' the Excel export's sheet holds the grid's header and rows
+            Dim sheet = File.ReadAllLines("Book1.sheet1.csv")
+            Assert.Equal(grid.Rows.Count + 1, sheet.Length)
+            Assert.StartsWith("""" & grid.Columns(0).ColumnName & """", sheet(0))
             Assert.False(File.Exists("sKakoJyu.db"))
         End Using
     End Sub
