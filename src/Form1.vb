@@ -31,6 +31,9 @@ Public Class Form1
     End Sub
 
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        ' Databases are opened by relative name but deleted under Application.StartupPath, so both
+        ' must name the exe's folder.
+        IO.Directory.SetCurrentDirectory(Application.StartupPath)
 
         Dim strSid As String
         Dim lngRc As Long
@@ -79,7 +82,6 @@ Public Class Form1
             RichTextBox1.Focus()
             RichTextBox1.AppendText(Message)
         Catch ex As Exception
-            Call PrintOut("PrintOut:" & Err.Description)
             Ejvread = "PrintOut:" & Err.Description
         End Try
     End Sub
@@ -337,6 +339,7 @@ Public Class Form1
                     Call PrintOut(Ejvread & vbCrLf)
                     Cursor = Cursors.Default
                     MessageBox.Show(Ejvread, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    Call JVClosing()
                     Ejvread = ""
                     Button1.Enabled = True
                     Button2.Enabled = True
@@ -494,7 +497,7 @@ Public Class Form1
                 sqlite.Open()
 
                 Using com As SQLiteCommand = sqlite.CreateCommand()
-                    com.CommandText = "pragma sync_mode=Normal"
+                    com.CommandText = "pragma synchronous=Normal"
                     com.ExecuteNonQuery()
                     com.CommandText = "PRAGMA journal_mode=WAL"
                     com.ExecuteNonQuery()
@@ -752,17 +755,17 @@ Public Class Form1
             'データベースをオープン
             Using sqlite = New System.Data.SQLite.SQLiteConnection("Data Source=" & "JVData.db")
                 sqlite.Open()
-                tran = sqlite.BeginTransaction()
 
                 Using com As SQLiteCommand = sqlite.CreateCommand()
                     '                                                                       1           2           3          4           5
                     com.CommandText = "CREATE TABLE IF NOT EXISTS RACE (rYear text, rMonthDay text, rJyoCD text, rKaiji text, rNichiji text, rRaceNum text, RACE text,
                                 PRIMARY KEY(rYear, rMonthDay, rJyoCD, rKaiji, rNichiji, rRaceNum))"
                     com.ExecuteNonQuery()
-                    com.CommandText = "pragma sync_mode=Normal"
+                    com.CommandText = "pragma synchronous=Normal"
                     com.ExecuteNonQuery()
                     com.CommandText = "PRAGMA journal_mode=WAL"
                     com.ExecuteNonQuery()
+                    tran = sqlite.BeginTransaction()
 
                     Using sqliteA = New System.Data.SQLite.SQLiteConnection("Data Source=" & "ktJVData.db")
                         sqliteA.Open()
@@ -848,17 +851,17 @@ Public Class Form1
             'データベースをオープン
             Using sqlite = New System.Data.SQLite.SQLiteConnection("Data Source=" & "JVData.db")
                 sqlite.Open()
-                tran = sqlite.BeginTransaction()
 
                 Using com As SQLiteCommand = sqlite.CreateCommand()
                     '                                                                       1           2            3           4          5         6           7         8           9        10
                     com.CommandText = "CREATE TABLE IF NOT EXISTS UMA_RACE (Year text, MonthDay text, JyoCD text, Kaiji text, Nichiji text, RaceNum text, Umaban text, KettoNum text, UMA_RACE text,
                                 PRIMARY KEY(Year, MonthDay, JyoCD, Kaiji, Nichiji, RaceNum, Umaban, KettoNum))"
                     com.ExecuteNonQuery()
-                    com.CommandText = "pragma sync_mode=Normal"
+                    com.CommandText = "pragma synchronous=Normal"
                     com.ExecuteNonQuery()
                     com.CommandText = "PRAGMA journal_mode=WAL"
                     com.ExecuteNonQuery()
+                    tran = sqlite.BeginTransaction()
 
                     Using sqliteA = New System.Data.SQLite.SQLiteConnection("Data Source=" & "ktJVData.db")
                         sqliteA.Open()
@@ -1258,6 +1261,7 @@ Public Class Form1
                 Call ToJVReadingk()
                 If Not (Ejvread = "") Then
                     Ejvread = "ToJVReading2:ToJVReading:" + Ejvread
+                    Call JVClosing()
                     Exit Sub
                 End If
 
@@ -1323,7 +1327,7 @@ Public Class Form1
                 sqlite.Open()
 
                 Using com As SQLiteCommand = sqlite.CreateCommand()
-                    com.CommandText = "pragma sync_mode=Normal"
+                    com.CommandText = "pragma synchronous=Normal"
                     com.ExecuteNonQuery()
                     com.CommandText = "PRAGMA journal_mode=WAL"
                     com.ExecuteNonQuery()
@@ -1478,7 +1482,7 @@ Public Class Form1
                     comA.CommandText = "CREATE TABLE IF NOT EXISTS Toku (tPkey text, tuPkey text, tMdd text, tYear text, tMonthDay text, tJyoCD text, tKaiji text, tNichiji text, tRaceNum text, KettoNum text, RACE text,
                                 PRIMARY KEY(tYear, tMonthDay, tJyoCD, tKaiji, tNichiji, tRaceNum, KettoNum))"
                     comA.ExecuteNonQuery()
-                    comA.CommandText = "pragma sync_mode=Normal"
+                    comA.CommandText = "pragma synchronous=Normal"
                     comA.ExecuteNonQuery()
                     comA.CommandText = "PRAGMA journal_mode=WAL"
                     comA.ExecuteNonQuery()
@@ -1685,6 +1689,7 @@ Public Class Form1
                     Call PrintOut(Ejvread & vbCrLf)
                     Cursor = Cursors.Default
                     MessageBox.Show(Ejvread, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    Call JVClosing()
                     Ejvread = ""
                     Button1.Enabled = True
                     Button2.Enabled = True
@@ -1839,7 +1844,7 @@ Public Class Form1
                 sqlite.Open()
 
                 Using com As SQLiteCommand = sqlite.CreateCommand()
-                    com.CommandText = "pragma sync_mode=Normal"
+                    com.CommandText = "pragma synchronous=Normal"
                     com.ExecuteNonQuery()
                     com.CommandText = "PRAGMA journal_mode=WAL"
                     com.ExecuteNonQuery()
@@ -2025,17 +2030,17 @@ Public Class Form1
             'データベースをオープン
             Using sqlite = New System.Data.SQLite.SQLiteConnection("Data Source=" & "sJVData.db")
                 sqlite.Open()
-                tran = sqlite.BeginTransaction()
 
                 Using com As SQLiteCommand = sqlite.CreateCommand()
                     '                                                                           1           2           3          4           5
                     com.CommandText = "CREATE TABLE IF NOT EXISTS RACEs (rYear text, rMonthDay text, rJyoCD text, rKaiji text, rNichiji text, rRaceNum text, RACE text,
                                 PRIMARY KEY(rYear, rMonthDay, rJyoCD, rKaiji, rNichiji, rRaceNum))"
                     com.ExecuteNonQuery()
-                    com.CommandText = "pragma sync_mode=Normal"
+                    com.CommandText = "pragma synchronous=Normal"
                     com.ExecuteNonQuery()
                     com.CommandText = "PRAGMA journal_mode=WAL"
                     com.ExecuteNonQuery()
+                    tran = sqlite.BeginTransaction()
 
                     Using sqliteA = New System.Data.SQLite.SQLiteConnection("Data Source=" & "ksJVData.db")
                         sqliteA.Open()
@@ -2124,17 +2129,17 @@ Public Class Form1
             'データベースをオープン
             Using sqlite = New System.Data.SQLite.SQLiteConnection("Data Source=" & "sJVData.db")
                 sqlite.Open()
-                tran = sqlite.BeginTransaction()
 
                 Using com As SQLiteCommand = sqlite.CreateCommand()
                     '                                                                           1           2            3           4          5         6           7         8           9        10
                     com.CommandText = "CREATE TABLE IF NOT EXISTS UMA_RACEs (Year text, MonthDay text, JyoCD text, Kaiji text, Nichiji text, RaceNum text, Umaban text, KettoNum text, UMA_RACE text,
                                 PRIMARY KEY(Year, MonthDay, JyoCD, Kaiji, Nichiji, RaceNum, Umaban, KettoNum))"
                     com.ExecuteNonQuery()
-                    com.CommandText = "pragma sync_mode=Normal"
+                    com.CommandText = "pragma synchronous=Normal"
                     com.ExecuteNonQuery()
                     com.CommandText = "PRAGMA journal_mode=WAL"
                     com.ExecuteNonQuery()
+                    tran = sqlite.BeginTransaction()
 
                     Using sqliteA = New System.Data.SQLite.SQLiteConnection("Data Source=" & "ksJVData.db")
                         sqliteA.Open()

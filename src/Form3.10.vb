@@ -160,7 +160,7 @@ Partial Public Class Form3
                                 PRIMARY KEY(Year, MonthDay, JyoCD, Kaiji, Nichiji, RaceNum, Umaban, KettoNum))"
                     Command.ExecuteNonQuery()
 
-                    Command.CommandText = "pragma sync_mode=Normal"
+                    Command.CommandText = "pragma synchronous=Normal"
                     Command.ExecuteNonQuery()
                     ' WAL lets the second connection below keep reading pUMA_RACEur2 while this
                     ' connection holds the open write transaction.

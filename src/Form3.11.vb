@@ -32,7 +32,7 @@ Partial Public Class Form3
                                                                     PRIMARY KEY(Year, MonthDay, JyoCD, Kaiji, Nichiji, RaceNum, Umaban, KettoNum, pYear, pMonthDay, pJyoCD, pKaiji, pNichiji, pRaceNum))"
                     cmdmade2.ExecuteNonQuery()
 
-                    cmdmade2.CommandText = "pragma sync_mode=Normal"
+                    cmdmade2.CommandText = "pragma synchronous=Normal"
                     cmdmade2.ExecuteNonQuery()
                     ' WAL lets the reader connections sc and scR read while scL holds its write
                     ' transaction open for the whole run.

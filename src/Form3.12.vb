@@ -27,7 +27,7 @@ Partial Public Class Form3
                         " pRACE text, Year text, MonthDay text, JyoCD text, Kaiji text, Nichiji text, RaceNum text, Umaban text, KettoNum text, rNo text, rrNo text, itu text, days text, interval text, Kurasu text, KurasuNo text, L3f text, L3fJyuni text, L3fJyuniS text, Time5s text, UMA_RACE text, RACE text, nenBamei text,
                                                                     PRIMARY KEY(Year, MonthDay, JyoCD, Kaiji, Nichiji, RaceNum, Umaban, KettoNum, pYear, pMonthDay, pJyoCD, pKaiji, pNichiji, pRaceNum))"
                     command.ExecuteNonQuery()
-                    command.CommandText = "pragma sync_mode=Normal"
+                    command.CommandText = "pragma synchronous=Normal"
                     command.ExecuteNonQuery()
                     ' This is set before BeginTransaction because SQLite does not switch journal
                     ' mode inside an open transaction. WAL lets connection1 and connection2 keep

@@ -308,6 +308,8 @@ Partial Public Class Form3
     End Sub
     Public Sub Comtori()
         Try
+            ' Stays "0" when no race matches, so the entry search then takes any date.
+            mNentuki = "0"
 
             Using dtojv As New SQLiteConnection("Data Source=JVData.db")
                 dtojv.Open()
@@ -411,10 +413,7 @@ Partial Public Class Form3
 
                             ' Each matching row overwrites mNentuki, so it ends as the year and
                             ' month-day of the last match in the ORDER BY. Four plus four digits
-                            ' give 8, which stays under Int32's 2147483647. With no match it keeps
-                            ' the previous search's value, or Nothing on the first search. In that
-                            ' case this parse fails and the 2: message is reported instead of the
-                            ' no-match one.
+                            ' give 8, which stays under Int32's 2147483647.
                             If Int32.TryParse(mNentuki, imNentuki) Then
                                 imNentuki = Int32.Parse(mNentuki)
                             Else

@@ -9,6 +9,8 @@ Partial Public Class Form3
     Public Sub Tbtori()
 
         Try
+            ' Stays "0" when no race matches, so the entry search then takes any date.
+            mNentuki = "0"
             ' The relative path resolves against the current working directory.
             Using sq As New SQLite.SQLiteConnection("Data Source=JVData.db")
                 sq.Open()
@@ -83,9 +85,6 @@ Partial Public Class Form3
                                 s = Nothing
                             Loop
                             sdr.Close()
-                            ' If no row matched, mNentuki is still Nothing on the first call, so
-                            ' this branch sets the conversion error and exits before the rCoun
-                            ' check below.
                             If Integer.TryParse(mNentuki, imNentuki) Then
                                 imNentuki = Integer.Parse(mNentuki)
                             Else

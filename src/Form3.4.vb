@@ -213,7 +213,7 @@ Partial Public Class Form3
                                 PRIMARY KEY(prYear, prMonthDay, prJyoCD, prKaiji, prNichiji, prRaceNum))"
                         com5.ExecuteNonQuery()
                         'maximum
-                        com5.CommandText = "pragma sync_mode=Normal"
+                        com5.CommandText = "pragma synchronous=Normal"
                         com5.ExecuteNonQuery()
                         com5.CommandText = "PRAGMA journal_mode=WAL"
                         com5.ExecuteNonQuery()
@@ -588,7 +588,7 @@ Partial Public Class Form3
         Catch ex As Exception
 
             Me.Cursor = Cursors.Default
-            MessageBox.Show(Emes, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Emes = Nothing
 
             'ボタン有効化

@@ -30,7 +30,7 @@ Partial Public Class Form3
                     reader = set9.Tables("PO")
                     myta.Dispose()
 
-                    sqlcmd.CommandText = "pragma sync_mode=Normal"
+                    sqlcmd.CommandText = "pragma synchronous=Normal"
                     sqlcmd.ExecuteNonQuery()
                     ' The journal mode cannot be changed inside a transaction, so this must run
                     ' before BeginTransaction.

@@ -35,7 +35,7 @@ Partial Public Class Form3
                     dt1 = ds1.Tables("PO")
                     da1.Dispose()
 
-                    cmd.CommandText = "pragma sync_mode=Normal"
+                    cmd.CommandText = "pragma synchronous=Normal"
                     cmd.ExecuteNonQuery()
                     cmd.CommandText = "PRAGMA journal_mode=WAL"
                     cmd.ExecuteNonQuery()
@@ -115,13 +115,13 @@ Partial Public Class Form3
                             ' Only the card row whose race key equals fkey gets the appended row.
                             If fkey = key Then
                                 ' Takes the latest run, since dt4 is ordered by Year and MonthDay.
-                                ' With no earlier runs, ma is -1 and the lookup throws, so the
-                                ' Catch ends the call without Commit.
+                                ' With no earlier runs (a debut), ma is -1 and the card's own
+                                ' record is read instead, so its age is kept as it is.
                                 Dim ma As Integer = dt4.Rows.Count - 1
                                 ' Column 8 is read by position, so the column order of UMA_RACE
                                 ' must stay as it is. Field 3 is used as the run's year and field
                                 ' 17 as the age.
-                                Dim Rbc = CStr(dt4.Rows(ma)(8)).Split(","c)
+                                Dim Rbc = CStr(If(ma < 0, row1.Item("pUMA_RACE"), dt4.Rows(ma)(8))).Split(","c)
                                 Dim py As String = Rbc(3)
                                 Dim pb As String = Rbc(17)
                                 Dim pfs As String = CStr(row1.Item("pUMA_RACE"))

@@ -40,7 +40,7 @@ Partial Public Class Form3
                     dt = ds.Tables("PO")
                     da0.Dispose()
 
-                    cmd.CommandText = "pragma sync_mode=Normal"
+                    cmd.CommandText = "pragma synchronous=Normal"
                     cmd.ExecuteNonQuery()
 
                     ' WALジャーナルに変更 遅い

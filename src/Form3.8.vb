@@ -59,7 +59,7 @@ Partial Public Class Form3
 
                     cc.Dispose()
 
-                    cmd.CommandText = ("pragma sync_mode=Normal")
+                    cmd.CommandText = ("pragma synchronous=Normal")
                     cmd.ExecuteNonQuery()
 
                     ' The journal mode is set before BeginTransaction because SQLite cannot switch
@@ -110,9 +110,9 @@ Partial Public Class Form3
                         ' races, newest first. It is the value written into the slots.
                         Dim aaa As Integer = 0
 
-                        ' NowTrackPre is declared outside the horse loop and is only filled while
-                        ' empty. Nothing below clears it, so the surface label taken from the
-                        ' first pUMA_RACE row is the one every later horse is compared with.
+                        ' NowTrackPre is declared outside the horse loop and cleared here, so
+                        ' each horse is compared with the surface of its own race.
+                        NowTrackPre = ""
                         If NowTrackPre = "" Then
 
                             Dim Rtex1 As String = row1("pRACE")

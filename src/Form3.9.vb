@@ -501,7 +501,7 @@ OWA:
 
                     '###配列セット
                     For rowInd = 0 To dt3.Rows.Count - 1
-                        mVal(rowInd, 0) = String.Format(dt3.Rows(rowInd)(colIndex - 1))
+                        mVal(rowInd, 0) = String.Format("{0}", dt3.Rows(rowInd)(colIndex - 1))
                     Next
 
                     ExcelStartPos = ExcelCells(rowIndex, colIndex)

@@ -16,7 +16,7 @@ Partial Public Class Form5
                     cmd.CommandText = "CREATE TABLE IF NOT EXISTS pUMA_RACE (pYear text, pMonthDay text, pJyoCD text, pKaiji text, pNichiji text, pRaceNum text, pUmaban text, pKettoNum text, pUMA_RACE text,  pRACE text,
                                                                     PRIMARY KEY(pYear, pMonthDay, pJyoCD, pKaiji, pNichiji, pRaceNum, pUmaban, pKettoNum))"
                     cmd.ExecuteNonQuery()
-                    cmd.CommandText = "pragma sync_mode=Normal"
+                    cmd.CommandText = "pragma synchronous=Normal"
                     cmd.ExecuteNonQuery()
                     cmd.CommandText = "PRAGMA journal_mode=WAL"
                     cmd.ExecuteNonQuery()

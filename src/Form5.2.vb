@@ -30,7 +30,7 @@ Partial Public Class Form5
                     adp.Fill(ds, "PO")
                     dt = ds.Tables("PO")
                     adp.Dispose()
-                    command.CommandText = "pragma sync_mode=Normal"
+                    command.CommandText = "pragma synchronous=Normal"
                     command.ExecuteNonQuery()
                     ' SQLite will not change the journal mode inside a transaction, so this has to
                     ' run before BeginTransaction.

@@ -33,7 +33,7 @@ Partial Public Class Form5
                     dtb = dts.Tables("PO")
                     adp.Dispose()
 
-                    cmd.CommandText = "pragma sync_mode=Normal"
+                    cmd.CommandText = "pragma synchronous=Normal"
                     cmd.ExecuteNonQuery()
                     ' journal_mode cannot be switched to WAL inside a transaction, so it runs
                     ' before BeginTransaction.

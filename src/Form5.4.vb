@@ -40,7 +40,7 @@ Partial Public Class Form5
                     OraDa.Fill(OraDs, "PO")
                     OraDt = OraDs.Tables("PO")
                     OraDa.Dispose()
-                    Cm.CommandText = "pragma sync_mode=Normal"
+                    Cm.CommandText = "pragma synchronous=Normal"
                     Cm.ExecuteNonQuery()
                     ' WAL is set before BeginTransaction because SQLite cannot switch to WAL
                     ' inside a transaction. The mode persists in the database file.
@@ -75,9 +75,9 @@ Partial Public Class Form5
                         Dim MyUmaDate As DateTime = New DateTime(CInt(OraRoww.Item("pYear")), CInt(Microsoft.VisualBasic.Left(OraRoww.Item("pMonthDay"), 2)), CInt(Microsoft.VisualBasic.Right(OraRoww.Item("pMonthDay"), 2)), 0, 0, 0)
                         Dim RaceCnt As Integer = 0
 
-                        ' MySiba is declared outside the entry loop. The surface label therefore
-                        ' comes from the first entry's pRACE field 35 and is reused for every
-                        ' later entry.
+                        ' MySiba is declared outside the entry loop and cleared here, so each
+                        ' entry's surface label comes from its own pRACE field 35.
+                        MySiba = ""
                         If MySiba = "" Then
                             Dim MyPRace As String = OraRoww.Item("pRACE")
                             If MyPRace.IndexOf("'"c) > -1 Then MyPRace = MyPRace.Replace("'", "''")

@@ -426,7 +426,7 @@ Partial Public Class Form5
                     For r2 = 0 To DtTbl.Rows.Count - 1
                         ' Every value is sent as text, including numbers. Excel then interprets it
                         ' according to the column's cell format.
-                        Data2(r2, 0) = String.Format(DtTbl.Rows(r2)(C - 1)) '10/01は文字列として出力/あとエクセルで変換
+                        Data2(r2, 0) = String.Format("{0}", DtTbl.Rows(r2)(C - 1)) '10/01は文字列として出力/あとエクセルで変換
                     Next
 
                     '次に1列Data(,c-1)は出力済み、出力した配列と同じサイズの空のセル範囲を取得

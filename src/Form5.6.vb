@@ -17,7 +17,7 @@ Partial Public Class Form5
                                 PRIMARY KEY(Year, MonthDay, JyoCD, Kaiji, Nichiji, RaceNum, Umaban, KettoNum))"
                     SQL_cmdx.ExecuteNonQuery()
 
-                    SQL_cmdx.CommandText = "pragma sync_mode=Normal"
+                    SQL_cmdx.CommandText = "pragma synchronous=Normal"
                     SQL_cmdx.ExecuteNonQuery()
                     ' This must run before BeginTransaction, because the journal mode cannot be
                     ' changed inside a transaction.

@@ -12,7 +12,7 @@ Partial Public Class Form5
                         "CREATE TABLE IF NOT EXISTS pUMA_RACEur4 (pYear text, pMonthDay text, pJyoCD text, pKaiji text, pNichiji text, pRaceNum text, pUmaban text, pKettoNum text, pUMA_RACE text,  pRACE text, Year text, MonthDay text, JyoCD text, Kaiji text, Nichiji text, RaceNum text, Umaban text, KettoNum text, rNo text, rrNo text, itu text, days text, interval text, Kurasu text, KurasuNo text, L3f text, L3fJyuni text, L3fJyuniS text, UMA_RACE text, RACE text, nenBamei text,
                                                                     PRIMARY KEY(Year, MonthDay, JyoCD, Kaiji, Nichiji, RaceNum, Umaban, KettoNum, pYear, pMonthDay, pJyoCD, pKaiji, pNichiji, pRaceNum))"
                     scmd.ExecuteNonQuery()
-                    scmd.CommandText = "pragma sync_mode=Normal" '高速化周りの設定個所
+                    scmd.CommandText = "pragma synchronous=Normal" '高速化周りの設定個所
                     scmd.ExecuteNonQuery()
                     ' In WAL mode, readers on the other connections can keep reading while scn
                     ' holds an open write transaction.

@@ -20,7 +20,7 @@ Partial Public Class Form5
 
                     Cmd.ExecuteNonQuery()
 
-                    Cmd.CommandText = "pragma sync_mode=Normal"
+                    Cmd.CommandText = "pragma synchronous=Normal"
                     Cmd.ExecuteNonQuery()
                     ' WAL lets the readers on Cn2 and Cn3 run while Cn holds the open write
                     ' transaction. The journal mode stays set in the database file after this run.

@@ -22,7 +22,7 @@ Partial Public Class Form5
             Dim sql As String
             ' The relative file name resolves against the working directory, while the delete at
             ' the end builds its path from Application.StartupPath, so both name the same file
-            ' only when the program runs with the startup folder as its working directory.
+            ' because Form1 makes the startup folder the working directory at start.
             Using Cn As New SQLite.SQLiteConnection("Data Source=sKakoJyu.db")
                 Cn.Open()
                 sql = "SELECT * FROM pUMA_RACEm ORDER BY pYear, pMonthDay, pUmaban, pKettoNum"
@@ -677,7 +677,7 @@ Partial Public Class Form5
                     stRow += 1
                     'データ行数 + 1
                     For i As Integer = 0 To pDT.Rows.Count - 1
-                        dataArr(i, 0) = String.Format(CStr(pDT.Rows(i)(j - 1)))
+                        dataArr(i, 0) = String.Format("{0}", CStr(pDT.Rows(i)(j - 1)))
                     Next
                     oXlRange = objCells.Item(stRow, j)
                     ' With 3 rows, the range covers rows 2 to 4 of column j.

@@ -35,8 +35,7 @@ Public Class FormSU
     'レース数
     Private raceCount As Integer
     ''' <summary>
-    ''' These counters are form fields that are never reset, so repeated setups in the same form
-    ''' instance keep adding to them.
+    ''' These counters are form fields, set to 0 where Dbr and Dbur start counting.
     ''' </summary>
     Private umaCount As Integer
 
@@ -239,6 +238,7 @@ Public Class FormSU
                     File.Delete(Application.StartupPath + "\JVDatak.db")
                     MessageBox.Show(Ejvread, "Error",
                                     MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    JVClosing()
                     Ejvread = ""
                     setup.Enabled = True
                     cmdCancel.Enabled = False
@@ -412,7 +412,7 @@ Public Class FormSU
                 'Create Command Object
                 Using command As SQLiteCommand = connection.CreateCommand
 
-                    command.CommandText = "pragma sync_mode=Normal"
+                    command.CommandText = "pragma synchronous=Normal"
                     command.ExecuteNonQuery()
                     command.CommandText = "PRAGMA journal_mode=WAL"
                     command.ExecuteNonQuery()
@@ -633,6 +633,7 @@ Public Class FormSU
     Private Sub Dbr()
         Try
             PrintOut("レースデータ登録中．．．" + vbCrLf)
+            raceCount = 0
             Me.Text = "レースデータ登録中．．．" + raceCount.ToString
             Application.DoEvents()
             Dim sqltrans As SQLiteTransaction
@@ -644,7 +645,7 @@ Public Class FormSU
                                 PRIMARY KEY(rYear, rMonthDay, rJyoCD, rKaiji, rNichiji, rRaceNum))")
                     IjyuCommand.ExecuteNonQuery()
 
-                    IjyuCommand.CommandText = "pragma sync_mode=Normal"
+                    IjyuCommand.CommandText = "pragma synchronous=Normal"
                     IjyuCommand.ExecuteNonQuery()
 
                     IjyuCommand.CommandText = "PRAGMA journal_mode=WAL"
@@ -751,6 +752,7 @@ Public Class FormSU
     Private Sub Dbur()
         Try
             PrintOut("馬データ登録中．．．" + vbCrLf)
+            umaCount = 0
             Me.Text = "馬データ登録中．．．" + umaCount.ToString
             Application.DoEvents()
             Dim sqltrans As SQLiteTransaction
@@ -762,7 +764,7 @@ Public Class FormSU
                                 PRIMARY KEY(Year, MonthDay, JyoCD, Kaiji, Nichiji, RaceNum, Umaban, KettoNum))")
                     IjyuCommand.ExecuteNonQuery()
 
-                    IjyuCommand.CommandText = "pragma sync_mode=Normal"
+                    IjyuCommand.CommandText = "pragma synchronous=Normal"
                     IjyuCommand.ExecuteNonQuery()
 
                     IjyuCommand.CommandText = "PRAGMA journal_mode=WAL"
@@ -908,6 +910,7 @@ Public Class FormSU
 
             If Ejvread <> "" Then
                 Ejvread = "JVReading2:JVReading:" + Ejvread
+                JVClosing()
                 Exit Sub
             End If
 
@@ -931,7 +934,6 @@ Public Class FormSU
             RichTextBox1.AppendText(Message)
 
         Catch
-            PrintOut("PrintOut:" + Err.Description + vbCrLf)
             Ejvread = "PrintOut:" + Err.Description
         End Try
     End Sub

@@ -31,6 +31,8 @@ Public Class Form6
             openFileDialog.Filter =
                 "SQLite Database (*.db;*.sqlite;*.sqlite3)|*.db;*.sqlite;*.sqlite3|All Files (*.*)|*.*"
             openFileDialog.Title = "データベースファイルを選択してください"
+            ' Keeps the working folder, where the other forms open their databases by name.
+            openFileDialog.RestoreDirectory = True
 
             If openFileDialog.ShowDialog() = DialogResult.OK Then
                 Dim dbFilePath As String = openFileDialog.FileName
@@ -38,14 +40,20 @@ Public Class Form6
                 Dim fileName As String = IO.Path.GetFileName(dbFilePath)
                 LabelDbPath.Text = fileName
                 LabelDbPath.ForeColor = Color.Black
-                LoadTableList(CurrentConnectionString)
+                ' The page shown from the previous file is not saved into this one.
+                CurrentTableName = ""
+                Try
+                    LoadTableList(CurrentConnectionString)
+                Catch ex As Exception
+                    MessageBox.Show(ex.Message, "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                End Try
             End If
         End Using
     End Sub
 
     Public Sub LoadTableList(connectionString As String)
         ' The filter skips SQLite's internal tables, such as sqlite_sequence.
-        Dim sqlQuery As String = "SELECT name FROM sqlite_master WHERE type='table' AND name NOT LIKE 'sqlite_%';"
+        Dim sqlQuery As String = "SELECT name FROM sqlite_master WHERE type='table' AND name NOT LIKE 'sqlite\_%' ESCAPE '\';"
         ListBox1.Items.Clear()
         Using connection As New SQLiteConnection(connectionString)
             Using command As New SQLiteCommand(sqlQuery, connection)
