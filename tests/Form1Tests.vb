@@ -31,6 +31,8 @@ Public Class Form1Tests
     <Fact>
     Public Sub SetupBuildsJVDataAndRefusesWhenRecent()
         Clean()
+        ' started from another folder, it still keeps its files beside the exe
+        Directory.SetCurrentDirectory(Path.GetTempPath())
         Dim main = StartMain()
         Assert.Contains("セットアップ完了", Setup(main))
         Assert.Equal(24L, Scalar("JVData.db", "SELECT COUNT(*) FROM RACE"))
@@ -103,6 +105,7 @@ Public Class Form1Tests
         Assert.Contains("完了: データ取込完了", Run(Sub() Click(main, "Button7")))
         Assert.Equal(1L, Scalar("sJVData.db", "SELECT COUNT(*) FROM RACEs"))
         Assert.Equal(6L, Scalar("sJVData.db", "SELECT COUNT(*) FROM UMA_RACEs"))
+        Assert.Equal("wal", Scalar("sJVData.db", "PRAGMA journal_mode"))
         Run(Sub() Click(main, "Button8"))
         Assert.False(File.Exists("sJVData.db"))
         main.Close()

@@ -43,6 +43,10 @@ Public Class Form3Tests
         Assert.Equal({"完了: 1R完了"}, Run(Sub() Click(f, "Button1")))
         Assert.Equal("朝日杯フューチュリティステークス", Grid(f).Rows(0).Cells(6).Value)
         f.Close()
+        f = Open3()
+        DirectCast(Priv(f, "TextBox1"), TextBox).Text = "*ないレース*"
+        Assert.Equal({"Error: 選択レースはありませんでした。"}, Run(Sub() Click(f, "Button1")))
+        f.Close()
     End Sub
 
     <Fact>
@@ -106,6 +110,43 @@ Public Class Form3Tests
         Assert.Equal(27, File.ReadAllLines("Book1.sheet1.csv").Length)
         f.Close()
     End Sub
+
+    ''' <summary>出力 with 特別登録 data (ToJVData.db) where one entered horse has never run.</summary>
+    <Fact>
+    Public Sub OutputTakesASpecialEntryHorseThatNeverRan()
+        SetUpData()
+        Dim m = StartMain()
+        Run(Sub() Click(m, "Button5"))
+        m.Close()
+        Scalar("JVData.db", "DELETE FROM UMA_RACE WHERE KettoNum = '2019100036'")
+        Dim f = Open3()
+        Choose(f, "*有馬記念*")
+        Assert.Equal({"完了: 4R完了"}, Run(Sub() Click(f, "Button1")))
+        Assert.Equal({"完了: 完了"}, Run(Sub() Click(f, "Button7")))
+        Assert.Equal(1L, Scalar("PiData.db", "SELECT COUNT(*) FROM pUMA_RACEu WHERE pKettoNum = '2019100036'"))
+        f.Close()
+    End Sub
+
+    ''' <summary>出力 compares each horse's earlier runs with the surface of its own race.</summary>
+    <Fact>
+    Public Sub OutputTakesTheSurfaceOfEachRace()
+        Dim arima = "2025,1228,06,05,09,11"
+        Dim alone = Histories({arima})
+        Assert.Equal(alone, Histories({"2020,0223,05,01,08,11", arima}))
+    End Sub
+
+    ''' <summary>出力 for the race keys typed into the grid; the 2025 horses' histories it made.</summary>
+    Private Shared Function Histories(keys As String()) As Object
+        SetUpData()
+        Dim f = Open3()
+        Run(Sub() Array.ForEach(keys, Sub(k) Click(f, "Button5")))
+        For i = 0 To keys.Length - 1
+            Grid(f).Rows(i).Cells(13).Value = keys(i)
+        Next
+        Assert.Equal({"完了: 完了"}, Run(Sub() Click(f, "Button7")))
+        f.Close()
+        Return Scalar("PiData.db", "SELECT group_concat(interval, '|') FROM (SELECT interval FROM pUMA_RACEur2 WHERE pYear = '2025' ORDER BY Year, MonthDay, KettoNum)")
+    End Function
 
     <Fact>
     Public Sub OutputStopsAtUnknownKeyAndOver200Rows()
@@ -199,9 +240,23 @@ Public Class Form3Tests
                 g.EndEdit()
                 f6.BindingContext(g.DataSource).EndCurrentEdit()
                 Click(f6, "ButtonSave")
+                ' an edit left unsaved is not written into the next file chosen
+                g.Rows(0).Cells("RACE").Value = "unsaved"
+                g.EndEdit()
+                f6.BindingContext(g.DataSource).EndCurrentEdit()
+                AnswerFileDialog(Path.Combine(Folder, "Other.db"))
+                Click(f6, "Button1")
+                Click(f6, "ButtonSave")
+                AnswerFileDialog(Path.Combine(Folder, "CodeTable.csv"))
+                Click(f6, "Button1")
                 f6.Close()
             End Sub)
-        Assert.Equal({"保存完了: 変更をデータベースに保存しました！"}, Run(Sub() Click(f, "Button6")))
+        File.Copy("JVData.db", "Other.db")
+        Dim seen = Run(Sub() Click(f, "Button6"))
+        Assert.Equal(2, seen.Count)
+        Assert.Equal("保存完了: 変更をデータベースに保存しました！", seen(0))
+        Assert.StartsWith("エラー: ", seen(1))
+        Assert.Equal(0L, Scalar("Other.db", "SELECT COUNT(*) FROM RACE WHERE RACE = 'unsaved'"))
         Assert.Equal({"RACE", "UMA_RACE"}, tables.Where(Function(t) t.Contains("RACE")).OrderBy(Function(t) t))
         Assert.Equal("1 ～ 24 件目 / 全 24 件 (1 / 1 ページ)", page)
         Assert.Equal(1L, Scalar("JVData.db", "SELECT COUNT(*) FROM RACE WHERE RACE = 'edited'"))

@@ -87,6 +87,24 @@ Public Class Form5Tests
         End Using
     End Sub
 
+    ''' <summary>データ作成 compares each runner's earlier runs with the surface of its own race.</summary>
+    <Fact>
+    Public Sub DataCreationTakesTheSurfaceOfEachRace()
+        Kako()
+        ' フェブラリーステークス 2020, a dirt race after the turf races of 2019
+        Const Feb = "pYear = '2020' AND pMonthDay = '0223'"
+        Const Histories = "SELECT group_concat(interval, '|') FROM (SELECT interval FROM pUMA_RACEur2 WHERE " & Feb & " ORDER BY Year, MonthDay, KettoNum)"
+        Dim amongAll = Scalar("KakoJyuK.db", Histories)
+        Scalar("KakoJyuK.db", "DELETE FROM pUMA_RACE WHERE NOT (" & Feb & ")")
+        Scalar("KakoJyuK.db", "DROP TABLE pUMA_RACEur2")
+        Using f = Open5()
+            ' the stopwatch that データ作成 starts before its steps
+            f.GetType().GetField("swt", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(f, Stopwatch.StartNew())
+            CallPrivate(f, "Testnow5")
+        End Using
+        Assert.Equal(Scalar("KakoJyuK.db", Histories), amongAll)
+    End Sub
+
     <Theory>
     <InlineData("RadioButton2", False)>
     <InlineData("RadioButton8", True)>
