@@ -520,8 +520,8 @@ OWA:
 
 
                     ' The range is one column of Rows.Count rows, so only that part of the buffer
-                    ' is written.
-                    ExcelRange.value = mVal
+                    ' is written. With no rows it would reach back over the header.
+                    If dt3.Rows.Count > 0 Then ExcelRange.value = mVal
 
                     Label1.Text = "処理中" & Mid(swt.Elapsed.ToString, 4, 5) & "経過"
                     System.Windows.Forms.Application.DoEvents()

@@ -446,7 +446,8 @@ Partial Public Class Form5
                             xc.NumberFormatLocal = "yyyy/mm/dd"
 
                     End Select
-                    xc.value = Data2
+                    ' With no rows the range would reach back over the header.
+                    If DtTbl.Rows.Count > 0 Then xc.value = Data2
                     Label1.Text = "処理中" & Mid(swt.Elapsed.ToString, 4, 5) & "経過"
                     Application.DoEvents()
                 Next

@@ -692,8 +692,8 @@ Partial Public Class Form5
                             oXlUsed.NumberFormatLocal = "@"
                     End Select
                     ' Excel takes only the top-left part of the array that fits the one-column
-                    ' range.
-                    oXlUsed.value = dataArr
+                    ' range. With no rows the range would reach back over the header.
+                    If pDT.Rows.Count > 0 Then oXlUsed.value = dataArr
                     '書込完了
                     Label1.Text = "処理中" + Mid(swt.Elapsed.ToString(), 4, 5) + "経過"
                     Application.DoEvents()
