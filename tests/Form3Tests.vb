@@ -17,10 +17,6 @@ Public Class Form3Tests
         DirectCast(Priv(f, "ComboBox3"), ComboBox).SelectedItem = item
     End Sub
 
-    Private Shared Sub SetPriv(obj As Object, name As String, value As Object)
-        obj.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(obj, value)
-    End Sub
-
     ''' <summary>出走馬名表 (Form1's Button7): sJVData.db from the sample data's newest week.</summary>
     Private Shared Sub ReadEntries()
         Dim m = StartMain()

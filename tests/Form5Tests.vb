@@ -99,7 +99,7 @@ Public Class Form5Tests
         Scalar("KakoJyuK.db", "DROP TABLE pUMA_RACEur2")
         Using f = Open5()
             ' the stopwatch that データ作成 starts before its steps
-            f.GetType().GetField("swt", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(f, Stopwatch.StartNew())
+            SetPriv(f, "swt", Stopwatch.StartNew())
             CallPrivate(f, "Testnow5")
         End Using
         Assert.Equal(Scalar("KakoJyuK.db", Histories), amongAll)

@@ -73,6 +73,11 @@ Public Module TestUtil
         Throw New MissingMemberException(name)
     End Function
 
+    ''' <summary>Sets a private field of obj.</summary>
+    Public Sub SetPriv(obj As Object, name As String, value As Object)
+        obj.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(obj, value)
+    End Sub
+
     ''' <summary>Calls a private method of obj.</summary>
     Public Function CallPrivate(obj As Object, name As String, ParamArray args As Object()) As Object
         Return obj.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(obj, args)
