@@ -539,8 +539,10 @@ OWA:
 
             Catch ex As Exception
                 ' 例外が発生した時の処理
-                ExcelApp.DisplayAlerts = False
-                ExcelApp.Quit()
+                If ExcelApp IsNot Nothing Then
+                    ExcelApp.DisplayAlerts = False
+                    ExcelApp.Quit()
+                End If
                 Throw
             Finally
 

@@ -713,8 +713,10 @@ Partial Public Class Form5
                 ' Alerts are turned off so that Quit does not prompt to save the unsaved book.
                 ' Throw passes the error to the outer Catch, which keeps only the message and
                 ' skips the deletion.
-                objExcelApp.DisplayAlerts = False
-                objExcelApp.Quit()
+                If objExcelApp IsNot Nothing Then
+                    objExcelApp.DisplayAlerts = False
+                    objExcelApp.Quit()
+                End If
                 Throw
 
             Finally
