@@ -17,10 +17,10 @@ Partial Public Class Form3
 
         ' These counters are declared outside the horse loop and keep their values between horses
         ' until they are zeroed after the insert loop. Any counter added here must also be reset
-        ' there. heavyCount counts earlier races whose going code is not 1, 2 or 3. trackCount
+        ' there. allCount counts earlier races whose abnormality code is not 1, 2 or 3. trackCount
         ' counts those on the same surface label. clsCount, jyoCount and cenCount count nested
         ' subsets of those.
-        Dim heavyCount, trackCount, clsCount, jyoCount, cenCount As Integer
+        Dim allCount, trackCount, clsCount, jyoCount, cenCount As Integer
         ' The ...No counters choose the slot (1 to 4) of the matching Cls, Jyo or Cen string. A
         ' value above 4 means the string is full and left as it is.
         Dim winClsNo, winJyoNo, winCenNo As Integer
@@ -213,7 +213,7 @@ Partial Public Class Form3
                         Dim oddsCls As String = "000,000,000,000"
                         Dim oddsJyo As String = "000,000,000,000"
                         Dim oddsCen As String = "000,000,000,000"
-                        ' The first... markers hold, as three digits, the count value (heavyCount,
+                        ' The first... markers hold, as three digits, the count value (allCount,
                         ' trackCount, clsCount, jyoCount or cenCount) at the first race where the
                         ' event happened. 000 means it never happened. 000 is also the not-yet-set
                         ' test, so each marker is written at most once per horse.
@@ -252,16 +252,16 @@ Partial Public Class Form3
                         Dim firstOddsCls As String = "000"
                         Dim firstOddsJyo As String = "000"
                         Dim firstOddsCen As String = "000"
-                        ' firstWinSp is the heavyCount of the first counted win whose race text
+                        ' firstWinSp is the allCount of the first counted win whose race text
                         ' field 24 is 13 or 14.
                         Dim firstWinSp As String = "000"
-                        ' This is five characters: the three-digit heavyCount followed by the
-                        ' two-character KurasuNo. For example, heavyCount 2 and class 31 give
+                        ' This is five characters: the three-digit allCount followed by the
+                        ' two-character KurasuNo. For example, allCount 2 and class 31 give
                         ' 00231. It stays 00000 until a matching win occurs in one of the listed
                         ' classes.
                         Dim firstWinSpKurasu As String = "00000"
-                        ' firstWinCls01 is the heavyCount of the first counted win in KurasuNo 01.
-                        ' firstSecondCls01 is the heavyCount of the first counted, non-winning
+                        ' firstWinCls01 is the allCount of the first counted win in KurasuNo 01.
+                        ' firstSecondCls01 is the allCount of the first counted, non-winning
                         ' KurasuNo 01 race whose field 40 is 02.
                         Dim firstWinCls01 As String = "000"
                         Dim firstSecondCls01 As String = "000"
@@ -295,9 +295,10 @@ Partial Public Class Form3
                             End If
                             Dim Rsp4() As String = Rtex4.Split(","c)
 
-                            ' odds is field 40 of UMA_RACE. The code treats 01 as a win everywhere
-                            ' below; any other value counts as not winning.
-                            Dim odds As String = Rsp2(40)
+                            ' kakuteiJyuni is field 40 of UMA_RACE, the finishing place. The code
+                            ' treats 01 as a win everywhere below; any other value counts as not
+                            ' winning.
+                            Dim kakuteiJyuni As String = Rsp2(40)
                             Dim d2st As New DateTime(CInt(row2("Year")), CInt(Strings.Left(CStr(row2("MonthDay")), 2)), CInt(Strings.Right(CStr(row2("MonthDay")), 2)), 0, 0, 0)
 
                             ' Only past races dated strictly before the current race are counted.
@@ -313,10 +314,10 @@ Partial Public Class Form3
                                 Dim Interval As String = Days.ToString("0000")
                                 td = Nothing
 
-                                ' Field 38 is the going code checked below. Field 65 is the rank9
-                                ' code, where +000 to +003 feed the d0 to d3 series.
-                                Dim baba0904 As String = Rsp2(38)
-                                Dim rank9 As String = Rsp2(65)
+                                ' Field 38 is the abnormality code checked below. Field 65 is the time
+                                ' difference code, where +000 to +003 feed the d0 to d3 series.
+                                Dim ijyoCD As String = Rsp2(38)
+                                Dim timeDiff As String = Rsp2(65)
                                 ' Field 51 carries odds with one implied decimal after the third
                                 ' digit: 0039 becomes 003.9, i.e. 3.9, and 0125 becomes 012.5. A
                                 ' value shorter than three characters throws inside Insert and
@@ -333,33 +334,33 @@ Partial Public Class Form3
                                     Exit Sub
                                 End If
 
-                                ' Every series below counts only rows whose going code in field 38
+                                ' Every series below counts only rows whose abnormality code in field 38
                                 ' is something other than 1, 2 or 3. Races with those codes
-                                ' neither advance heavyCount nor take a slot, though they still
+                                ' neither advance allCount nor take a slot, though they still
                                 ' advanced aaa above.
-                                If baba0904 <> "1" AndAlso baba0904 <> "2" AndAlso baba0904 <> "3" Then
-                                    heavyCount += 1
+                                If ijyoCD <> "1" AndAlso ijyoCD <> "2" AndAlso ijyoCD <> "3" Then
+                                    allCount += 1
 
                                     ' The win block, the d0 to d3 block and the fav/odds block
                                     ' below are independent, so one race can fill a win slot and a
                                     ' fav slot at the same time.
-                                    If odds = "01" Then
+                                    If kakuteiJyuni = "01" Then
                                         ' Rows come newest first, so this marker is the number of
                                         ' counted races from the current race back to the most
                                         ' recent win.
                                         If firstWinAll = "000" Then
-                                            firstWinAll = heavyCount.ToString("000")
+                                            firstWinAll = allCount.ToString("000")
                                         End If
-                                        ' Races after the fourth still advance heavyCount and can
+                                        ' Races after the fourth still advance allCount and can
                                         ' set a first... marker, but they take no slot.
-                                        If heavyCount <= 4 Then
-                                            Select Case heavyCount
+                                        If allCount <= 4 Then
+                                            Select Case allCount
                                                 Case 4
                                                     ' Case n keeps the first n-1 fields and their commas
                                                     ' (Left 4, 8 or 12) and writes field n. The rest is
                                                     ' padded with ,000 so the string stays 15
-                                                    ' characters. Example: a win at aaa 2 as heavyCount
-                                                    ' 1 gives 002,000,000,000; a loss as heavyCount 2
+                                                    ' characters. Example: a win at aaa 2 as allCount
+                                                    ' 1 gives 002,000,000,000; a loss as allCount 2
                                                     ' then gives 002,999,000,000.
                                                     winAll = Strings.Left(winAll, 12) & aaa.ToString("000")
                                                 Case 3
@@ -374,14 +375,14 @@ Partial Public Class Form3
                                         ' hold the two characters 01, not the number 1.
                                         If row2("KurasuNo") = "01" Then
                                             If firstWinCls01 = "000" Then
-                                                firstWinCls01 = heavyCount.ToString("000")
+                                                firstWinCls01 = allCount.ToString("000")
                                             End If
                                         End If
                                         ' Field 24 is read from the past race's RACE text, not
                                         ' from the horse's row.
                                         If Rsp4(24) = "13" OrElse Rsp4(24) = "14" Then
                                             If firstWinSp = "000" Then
-                                                firstWinSp = heavyCount.ToString("000")
+                                                firstWinSp = allCount.ToString("000")
                                             End If
 
                                             ' Only the listed classes set this marker. A win in
@@ -391,49 +392,49 @@ Partial Public Class Form3
                                             If firstWinSpKurasu = "00000" Then
                                                 Select Case row2("KurasuNo")
                                                     Case "11"
-                                                        firstWinSpKurasu = heavyCount.ToString("000") & "11"
+                                                        firstWinSpKurasu = allCount.ToString("000") & "11"
                                                     Case "12"
-                                                        firstWinSpKurasu = heavyCount.ToString("000") & "12"
+                                                        firstWinSpKurasu = allCount.ToString("000") & "12"
                                                     Case "13"
-                                                        firstWinSpKurasu = heavyCount.ToString("000") & "13"
+                                                        firstWinSpKurasu = allCount.ToString("000") & "13"
                                                     Case "31"
-                                                        firstWinSpKurasu = heavyCount.ToString("000") & "31"
+                                                        firstWinSpKurasu = allCount.ToString("000") & "31"
                                                     Case "32"
-                                                        firstWinSpKurasu = heavyCount.ToString("000") & "32"
+                                                        firstWinSpKurasu = allCount.ToString("000") & "32"
                                                     Case "33"
-                                                        firstWinSpKurasu = heavyCount.ToString("000") & "33"
+                                                        firstWinSpKurasu = allCount.ToString("000") & "33"
                                                     Case "14"
-                                                        firstWinSpKurasu = heavyCount.ToString("000") & "14"
+                                                        firstWinSpKurasu = allCount.ToString("000") & "14"
                                                     Case "15"
-                                                        firstWinSpKurasu = heavyCount.ToString("000") & "15"
+                                                        firstWinSpKurasu = allCount.ToString("000") & "15"
                                                     Case "34"
-                                                        firstWinSpKurasu = heavyCount.ToString("000") & "34"
+                                                        firstWinSpKurasu = allCount.ToString("000") & "34"
                                                     Case "35"
-                                                        firstWinSpKurasu = heavyCount.ToString("000") & "35"
+                                                        firstWinSpKurasu = allCount.ToString("000") & "35"
                                                     Case "36"
-                                                        firstWinSpKurasu = heavyCount.ToString("000") & "36"
+                                                        firstWinSpKurasu = allCount.ToString("000") & "36"
                                                     Case "38"
-                                                        firstWinSpKurasu = heavyCount.ToString("000") & "38"
+                                                        firstWinSpKurasu = allCount.ToString("000") & "38"
                                                     Case "19"
-                                                        firstWinSpKurasu = heavyCount.ToString("000") & "19"
+                                                        firstWinSpKurasu = allCount.ToString("000") & "19"
                                                     Case "20"
-                                                        firstWinSpKurasu = heavyCount.ToString("000") & "20"
+                                                        firstWinSpKurasu = allCount.ToString("000") & "20"
                                                     Case "39"
-                                                        firstWinSpKurasu = heavyCount.ToString("000") & "39"
+                                                        firstWinSpKurasu = allCount.ToString("000") & "39"
                                                     Case "40"
-                                                        firstWinSpKurasu = heavyCount.ToString("000") & "40"
+                                                        firstWinSpKurasu = allCount.ToString("000") & "40"
                                                     Case "41"
-                                                        firstWinSpKurasu = heavyCount.ToString("000") & "41"
+                                                        firstWinSpKurasu = allCount.ToString("000") & "41"
                                                     Case "42"
-                                                        firstWinSpKurasu = heavyCount.ToString("000") & "42"
+                                                        firstWinSpKurasu = allCount.ToString("000") & "42"
                                                 End Select
                                             End If
                                         End If
 
-                                        ' A win is not a rank9 outcome, so all four margin series
+                                        ' A win is not a timeDiff outcome, so all four margin series
                                         ' get 999 in this slot.
-                                        If heavyCount <= 4 Then
-                                            Select Case heavyCount
+                                        If allCount <= 4 Then
+                                            Select Case allCount
                                                 Case 4
                                                     d0All = Strings.Left(d0All, 12) & "999"
                                                     d1All = Strings.Left(d1All, 12) & "999"
@@ -457,8 +458,8 @@ Partial Public Class Form3
                                             End Select
                                         End If
                                     Else
-                                        If heavyCount <= 4 Then
-                                            Select Case heavyCount
+                                        If allCount <= 4 Then
+                                            Select Case allCount
                                                 Case 4
                                                     winAll = Strings.Left(winAll, 12) & "999"
                                                 Case 3
@@ -474,21 +475,21 @@ Partial Public Class Form3
                                         ' A 02 in a winning row cannot occur here, since that row
                                         ' took the win branch.
                                         If row2("KurasuNo") = "01" Then
-                                            If odds = "02" Then
+                                            If kakuteiJyuni = "02" Then
                                                 If firstSecondCls01 = "000" Then
-                                                    firstSecondCls01 = heavyCount.ToString("000")
+                                                    firstSecondCls01 = allCount.ToString("000")
                                                 End If
                                             End If
                                         End If
 
                                         ' Exactly one of d0 to d3 gets aaa in this slot, and the
                                         ' other three get 999.
-                                        If rank9 = "+000" Then
+                                        If timeDiff = "+000" Then
                                             If firstD0All = "000" Then
-                                                firstD0All = heavyCount.ToString("000")
+                                                firstD0All = allCount.ToString("000")
                                             End If
-                                            If heavyCount <= 4 Then
-                                                Select Case heavyCount
+                                            If allCount <= 4 Then
+                                                Select Case allCount
                                                     Case 4
                                                         d0All = Strings.Left(d0All, 12) & aaa.ToString("000")
                                                         d1All = Strings.Left(d1All, 12) & "999"
@@ -511,12 +512,12 @@ Partial Public Class Form3
                                                         d3All = "999,000,000,000"
                                                 End Select
                                             End If
-                                        ElseIf rank9 = "+001" Then
+                                        ElseIf timeDiff = "+001" Then
                                             If firstD1All = "000" Then
-                                                firstD1All = heavyCount.ToString("000")
+                                                firstD1All = allCount.ToString("000")
                                             End If
-                                            If heavyCount <= 4 Then
-                                                Select Case heavyCount
+                                            If allCount <= 4 Then
+                                                Select Case allCount
                                                     Case 4
                                                         d1All = Strings.Left(d1All, 12) & aaa.ToString("000")
                                                         d0All = Strings.Left(d0All, 12) & "999"
@@ -539,12 +540,12 @@ Partial Public Class Form3
                                                         d3All = "999,000,000,000"
                                                 End Select
                                             End If
-                                        ElseIf rank9 = "+002" Then
+                                        ElseIf timeDiff = "+002" Then
                                             If firstD2All = "000" Then
-                                                firstD2All = heavyCount.ToString("000")
+                                                firstD2All = allCount.ToString("000")
                                             End If
-                                            If heavyCount <= 4 Then
-                                                Select Case heavyCount
+                                            If allCount <= 4 Then
+                                                Select Case allCount
                                                     Case 4
                                                         d2All = Strings.Left(d2All, 12) & aaa.ToString("000")
                                                         d0All = Strings.Left(d0All, 12) & "999"
@@ -567,12 +568,12 @@ Partial Public Class Form3
                                                         d3All = "999,000,000,000"
                                                 End Select
                                             End If
-                                        ElseIf rank9 = "+003" Then
+                                        ElseIf timeDiff = "+003" Then
                                             If firstD3All = "000" Then
-                                                firstD3All = heavyCount.ToString("000")
+                                                firstD3All = allCount.ToString("000")
                                             End If
-                                            If heavyCount <= 4 Then
-                                                Select Case heavyCount
+                                            If allCount <= 4 Then
+                                                Select Case allCount
                                                     Case 4
                                                         d3All = Strings.Left(d3All, 12) & aaa.ToString("000")
                                                         d0All = Strings.Left(d0All, 12) & "999"
@@ -596,10 +597,10 @@ Partial Public Class Form3
                                                 End Select
                                             End If
                                         Else
-                                            ' A rank9 code outside +000 to +003 marks all four
+                                            ' A timeDiff code outside +000 to +003 marks all four
                                             ' margin series as not happened for this slot.
-                                            If heavyCount <= 4 Then
-                                                Select Case heavyCount
+                                            If allCount <= 4 Then
+                                                Select Case allCount
                                                     Case 4
                                                         d0All = Strings.Left(d0All, 12) & "999"
                                                         d1All = Strings.Left(d1All, 12) & "999"
@@ -632,10 +633,10 @@ Partial Public Class Form3
                                     ' favourite.
                                     If Rsp2(52) = "01" Then
                                         If firstFavAll = "000" Then
-                                            firstFavAll = heavyCount.ToString("000")
+                                            firstFavAll = allCount.ToString("000")
                                         End If
-                                        If heavyCount <= 4 Then
-                                            Select Case heavyCount
+                                        If allCount <= 4 Then
+                                            Select Case allCount
                                                 Case 4
                                                     favAll = Strings.Left(favAll, 12) & aaa.ToString("000")
                                                 Case 3
@@ -648,8 +649,8 @@ Partial Public Class Form3
                                         End If
                                         ' A favourite never counts as short-priced, so the odds
                                         ' slot gets 999 here.
-                                        If heavyCount <= 4 Then
-                                            Select Case heavyCount
+                                        If allCount <= 4 Then
+                                            Select Case allCount
                                                 Case 4
                                                     oddsAll = Strings.Left(oddsAll, 12) & "999"
                                                 Case 3
@@ -663,8 +664,8 @@ Partial Public Class Form3
                                     Else
                                         ' Not favourite: the fav slot gets 999, and the odds test
                                         ' below decides the odds slot.
-                                        If heavyCount <= 4 Then
-                                            Select Case heavyCount
+                                        If allCount <= 4 Then
+                                            Select Case allCount
                                                 Case 4
                                                     favAll = Strings.Left(favAll, 12) & "999"
                                                 Case 3
@@ -679,10 +680,10 @@ Partial Public Class Form3
                                         ' includes 3.9 itself, so 0039 counts and 0040 does not.
                                         If OudNum <> 0 AndAlso OudNum <= 3.9 Then
                                             If firstOddsAll = "000" Then
-                                                firstOddsAll = heavyCount.ToString("000")
+                                                firstOddsAll = allCount.ToString("000")
                                             End If
-                                            If heavyCount <= 4 Then
-                                                Select Case heavyCount
+                                            If allCount <= 4 Then
+                                                Select Case allCount
                                                     Case 4
                                                         oddsAll = Strings.Left(oddsAll, 12) & aaa.ToString("000")
                                                     Case 3
@@ -694,8 +695,8 @@ Partial Public Class Form3
                                                 End Select
                                             End If
                                         Else
-                                            If heavyCount <= 4 Then
-                                                Select Case heavyCount
+                                            If allCount <= 4 Then
+                                                Select Case allCount
                                                     Case 4
                                                         oddsAll = Strings.Left(oddsAll, 12) & "999"
                                                     Case 3
@@ -711,12 +712,12 @@ Partial Public Class Form3
 
                                     ' The past race's surface comes from field 35 of its own RACE
                                     ' text and uses the same ranges as the current race.
-                                    Dim pUMA_RACE4 As String = Rsp4(35)
-                                    Dim NowTrack As Integer
+                                    Dim pastTrack As String = Rsp4(35)
+                                    Dim aPastTrack As Integer
                                     ' Unlike the odds check, a bad surface code here shows a box
                                     ' and calls Buttyu before leaving.
-                                    If IsNumeric(pUMA_RACE4) Then
-                                        NowTrack = Integer.Parse(pUMA_RACE4)
+                                    If IsNumeric(pastTrack) Then
+                                        aPastTrack = Integer.Parse(pastTrack)
                                     Else
                                         Me.Cursor = Cursors.Default
                                         MessageBox.Show("Dt芝ダ障エラー", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -724,17 +725,17 @@ Partial Public Class Form3
                                         System.GC.Collect()
                                         Exit Sub
                                     End If
-                                    Select Case NowTrack
+                                    Select Case aPastTrack
                                         Case 10 To 22
-                                            pUMA_RACE4 = "芝"
+                                            pastTrack = "芝"
                                         Case 23 To 26
-                                            pUMA_RACE4 = "ダート"
+                                            pastTrack = "ダート"
                                         Case 27 To 29
-                                            pUMA_RACE4 = "サンド"
+                                            pastTrack = "サンド"
                                         Case 51 To 59
-                                            pUMA_RACE4 = "障害"
+                                            pastTrack = "障害"
                                         Case 0
-                                            pUMA_RACE4 = "未"
+                                            pastTrack = "未"
                                         Case Else
                                             Me.Cursor = Cursors.Default
                                             MessageBox.Show("芝ダ障エラー", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -742,20 +743,20 @@ Partial Public Class Form3
                                             System.GC.Collect()
                                             Exit Sub
                                     End Select
-                                    ' Only the label in pUMA_RACE4 is used below; the numeric code
+                                    ' Only the label in pastTrack is used below; the numeric code
                                     ' is not needed after the Select.
-                                    NowTrack = 0
+                                    aPastTrack = 0
 
                                     ' Only counted races with the same surface label as
                                     ' NowTrackPre feed the Trk, Cls, Jyo and Cen series. The All
                                     ' series above takes every counted race regardless of surface.
-                                    If NowTrackPre = pUMA_RACE4 Then
+                                    If NowTrackPre = pastTrack Then
                                         trackCount += 1
 
                                         ' Same-surface win. The Trk slot follows trackCount, while
                                         ' class 01 wins also take Cls, Jyo and Cen slots right
                                         ' below.
-                                        If odds = "01" Then
+                                        If kakuteiJyuni = "01" Then
                                             If firstWinTrk = "000" Then
                                                 firstWinTrk = trackCount.ToString("000")
                                             End If
@@ -886,10 +887,10 @@ Partial Public Class Form3
                                                 End Select
                                             End If
 
-                                            ' Same-surface races split by rank9 exactly as in the
+                                            ' Same-surface races split by timeDiff exactly as in the
                                             ' All series. Class 01 races with this code also take
                                             ' a Cls, Jyo and Cen slot below.
-                                            If rank9 = "+000" Then
+                                            If timeDiff = "+000" Then
                                                 If firstD0Trk = "000" Then
                                                     firstD0Trk = trackCount.ToString("000")
                                                 End If
@@ -917,7 +918,7 @@ Partial Public Class Form3
                                                             d3Trk = "999,000,000,000"
                                                     End Select
                                                 End If
-                                                ' Class 01 with this rank9 code moves only d0ClsNo,
+                                                ' Class 01 with this timeDiff code moves only d0ClsNo,
                                                 ' d0JyoNo and d0CenNo. The other margin series get
                                                 ' no 999 for this race, and for class 01 wins none
                                                 ' of the d series move.
@@ -977,7 +978,7 @@ Partial Public Class Form3
                                                         End Select
                                                     End If
                                                 End If
-                                            ElseIf rank9 = "+001" Then
+                                            ElseIf timeDiff = "+001" Then
                                                 If firstD1Trk = "000" Then
                                                     firstD1Trk = trackCount.ToString("000")
                                                 End If
@@ -1061,7 +1062,7 @@ Partial Public Class Form3
                                                         End Select
                                                     End If
                                                 End If
-                                            ElseIf rank9 = "+002" Then
+                                            ElseIf timeDiff = "+002" Then
                                                 If firstD2Trk = "000" Then
                                                     firstD2Trk = trackCount.ToString("000")
                                                 End If
@@ -1145,7 +1146,7 @@ Partial Public Class Form3
                                                         End Select
                                                     End If
                                                 End If
-                                            ElseIf rank9 = "+003" Then
+                                            ElseIf timeDiff = "+003" Then
                                                 If firstD3Trk = "000" Then
                                                     firstD3Trk = trackCount.ToString("000")
                                                 End If
@@ -1471,7 +1472,7 @@ Partial Public Class Form3
                                             ' A non-01 win uses clsCount directly; it was already
                                             ' advanced above, so the first non-01 race in this
                                             ' series is numbered 001.
-                                            If odds = "01" Then
+                                            If kakuteiJyuni = "01" Then
                                                 If firstWinCls = "000" Then
                                                     firstWinCls = clsCount.ToString("000")
                                                 End If
@@ -1553,10 +1554,10 @@ Partial Public Class Form3
                                                     End Select
                                                 End If
 
-                                                ' The rank9 split in the Cls series mirrors the All
+                                                ' The timeDiff split in the Cls series mirrors the All
                                                 ' series: aaa for the matching code, 999 for the
                                                 ' other three.
-                                                If rank9 = "+000" Then
+                                                If timeDiff = "+000" Then
                                                     If firstD0Cls = "000" Then
                                                         firstD0Cls = clsCount.ToString("000")
                                                     End If
@@ -1608,7 +1609,7 @@ Partial Public Class Form3
                                                                 d3Cls = "999,000,000,000"
                                                         End Select
                                                     End If
-                                                ElseIf rank9 = "+001" Then
+                                                ElseIf timeDiff = "+001" Then
                                                     If firstD1Cls = "000" Then
                                                         firstD1Cls = clsCount.ToString("000")
                                                     End If
@@ -1660,7 +1661,7 @@ Partial Public Class Form3
                                                                 d3Cls = "999,000,000,000"
                                                         End Select
                                                     End If
-                                                ElseIf rank9 = "+002" Then
+                                                ElseIf timeDiff = "+002" Then
                                                     If firstD2Cls = "000" Then
                                                         firstD2Cls = clsCount.ToString("000")
                                                     End If
@@ -1712,7 +1713,7 @@ Partial Public Class Form3
                                                                 d3Cls = "999,000,000,000"
                                                         End Select
                                                     End If
-                                                ElseIf rank9 = "+003" Then
+                                                ElseIf timeDiff = "+003" Then
                                                     If firstD3Cls = "000" Then
                                                         firstD3Cls = clsCount.ToString("000")
                                                     End If
@@ -1765,7 +1766,7 @@ Partial Public Class Form3
                                                         End Select
                                                     End If
                                                 Else
-                                                    ' A rank9 code outside +000 to +003 gives 999 to all
+                                                    ' A timeDiff code outside +000 to +003 gives 999 to all
                                                     ' four Cls margin series.
                                                     If d0ClsNo <= 4 Then
                                                         Select Case d0ClsNo
@@ -1961,7 +1962,7 @@ Partial Public Class Form3
 
                                                 ' A win in the Jyo series gives aaa to winJyo and
                                                 ' 999 to the four margin series.
-                                                If odds = "01" Then
+                                                If kakuteiJyuni = "01" Then
                                                     If firstWinJyo = "000" Then
                                                         firstWinJyo = jyoCount.ToString("000")
                                                     End If
@@ -2027,7 +2028,7 @@ Partial Public Class Form3
                                                     End If
                                                 Else
                                                     ' A race that did not win gets 999 in winJyo, then
-                                                    ' the rank9 split decides the margin slots.
+                                                    ' the timeDiff split decides the margin slots.
                                                     If winJyoNo <= 4 Then
                                                         Select Case winJyoNo
                                                             Case 4
@@ -2041,9 +2042,9 @@ Partial Public Class Form3
                                                         End Select
                                                     End If
 
-                                                    ' The rank9 split in the Jyo series mirrors the All
+                                                    ' The timeDiff split in the Jyo series mirrors the All
                                                     ' series.
-                                                    If rank9 = "+000" Then
+                                                    If timeDiff = "+000" Then
                                                         If firstD0Jyo = "000" Then
                                                             firstD0Jyo = jyoCount.ToString("000")
                                                         End If
@@ -2095,7 +2096,7 @@ Partial Public Class Form3
                                                                     d3Jyo = "999,000,000,000"
                                                             End Select
                                                         End If
-                                                    ElseIf rank9 = "+001" Then
+                                                    ElseIf timeDiff = "+001" Then
                                                         If firstD1Jyo = "000" Then
                                                             firstD1Jyo = jyoCount.ToString("000")
                                                         End If
@@ -2147,7 +2148,7 @@ Partial Public Class Form3
                                                                     d3Jyo = "999,000,000,000"
                                                             End Select
                                                         End If
-                                                    ElseIf rank9 = "+002" Then
+                                                    ElseIf timeDiff = "+002" Then
                                                         If firstD2Jyo = "000" Then
                                                             firstD2Jyo = jyoCount.ToString("000")
                                                         End If
@@ -2199,7 +2200,7 @@ Partial Public Class Form3
                                                                     d3Jyo = "999,000,000,000"
                                                             End Select
                                                         End If
-                                                    ElseIf rank9 = "+003" Then
+                                                    ElseIf timeDiff = "+003" Then
                                                         If firstD3Jyo = "000" Then
                                                             firstD3Jyo = jyoCount.ToString("000")
                                                         End If
@@ -2396,7 +2397,7 @@ Partial Public Class Form3
 
                                                     ' A win in the Cen series gives aaa to winCen and
                                                     ' 999 to the four margin series.
-                                                    If odds = "01" Then
+                                                    If kakuteiJyuni = "01" Then
                                                         If firstWinCen = "000" Then
                                                             firstWinCen = cenCount.ToString("000")
                                                         End If
@@ -2462,7 +2463,7 @@ Partial Public Class Form3
                                                         End If
                                                     Else
                                                         ' A race that did not win gets 999 in winCen, then
-                                                        ' the rank9 split decides the margin slots.
+                                                        ' the timeDiff split decides the margin slots.
                                                         If winCenNo <= 4 Then
                                                             Select Case winCenNo
                                                                 Case 4
@@ -2476,9 +2477,9 @@ Partial Public Class Form3
                                                             End Select
                                                         End If
 
-                                                        ' The rank9 split in the Cen series mirrors the All
+                                                        ' The timeDiff split in the Cen series mirrors the All
                                                         ' series.
-                                                        If rank9 = "+000" Then
+                                                        If timeDiff = "+000" Then
                                                             If firstD0Cen = "000" Then
                                                                 firstD0Cen = cenCount.ToString("000")
                                                             End If
@@ -2530,7 +2531,7 @@ Partial Public Class Form3
                                                                         d3Cen = "999,000,000,000"
                                                                 End Select
                                                             End If
-                                                        ElseIf rank9 = "+001" Then
+                                                        ElseIf timeDiff = "+001" Then
                                                             If firstD1Cen = "000" Then
                                                                 firstD1Cen = cenCount.ToString("000")
                                                             End If
@@ -2582,7 +2583,7 @@ Partial Public Class Form3
                                                                         d3Cen = "999,000,000,000"
                                                                 End Select
                                                             End If
-                                                        ElseIf rank9 = "+002" Then
+                                                        ElseIf timeDiff = "+002" Then
                                                             If firstD2Cen = "000" Then
                                                                 firstD2Cen = cenCount.ToString("000")
                                                             End If
@@ -2634,7 +2635,7 @@ Partial Public Class Form3
                                                                         d3Cen = "999,000,000,000"
                                                                 End Select
                                                             End If
-                                                        ElseIf rank9 = "+003" Then
+                                                        ElseIf timeDiff = "+003" Then
                                                             If firstD3Cen = "000" Then
                                                                 firstD3Cen = cenCount.ToString("000")
                                                             End If
@@ -2820,8 +2821,8 @@ Partial Public Class Form3
                                     End If
                                 End If
 
-                                rank9 = ""
-                                rank9 = Nothing
+                                timeDiff = ""
+                                timeDiff = Nothing
                             End If
 
                             ' firstList has 39 fields. First come 35 markers: win, d0, d1, d2, d3,
@@ -2935,7 +2936,7 @@ Partial Public Class Form3
                         ' The counters live outside the horse loop, so they must be zeroed here.
                         ' Without this, counts and slot positions would carry over to the next
                         ' horse.
-                        heavyCount = 0
+                        allCount = 0
                         trackCount = 0
                         clsCount = 0
                         jyoCount = 0
