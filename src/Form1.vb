@@ -774,31 +774,31 @@ Public Class Form1
                             Using readerA As SQLiteDataReader = comA.ExecuteReader()
                                 If readerA.HasRows Then
                                     Dim sKey As String
-                                    Dim sPKey As String
+                                    Dim sData As String
 
                                     sKey = "abc"
                                     While readerA.Read()
-                                        sPKey = CType(readerA("RACE"), String)
-                                        If sPKey.IndexOf("'"c) > -1 Then
-                                            sPKey = sPKey.Replace("'", "''")
+                                        sData = CType(readerA("RACE"), String)
+                                        If sData.IndexOf("'"c) > -1 Then
+                                            sData = sData.Replace("'", "''")
                                         End If
                                         Dim data() As String
-                                        data = sPKey.Split(","c)
+                                        data = sData.Split(","c)
                                         Dim SCob As String
                                         SCob = data(1)
-                                        Dim sPKey2 As String
-                                        sPKey2 = readerA("rPkey")
+                                        Dim sPKey As String
+                                        sPKey = readerA("rPkey")
 
                                         '前回と今回のキーが違う場合登録処理（前回と同一の場合（昔のデータ）は上書きされるため登録不要）
-                                        If sKey <> sPKey2 Then
+                                        If sKey <> sPKey Then
 
                                             If SCob <> "0" Then
                                                 com.CommandText = "INSERT INTO RACE (rYear, rMonthDay, rJyoCD, rKaiji, rNichiji, rRaceNum, RACE) 
-                                                                                                    VALUES('" & readerA("rYear") & "', '" & readerA("rMonthDay") & "', '" & readerA("rJyoCD") & "', '" & readerA("rKaiji") & "', '" & readerA("rNichiji") & "', '" & readerA("rRaceNum") & "', '" & sPKey & "')
+                                                                                                    VALUES('" & readerA("rYear") & "', '" & readerA("rMonthDay") & "', '" & readerA("rJyoCD") & "', '" & readerA("rKaiji") & "', '" & readerA("rNichiji") & "', '" & readerA("rRaceNum") & "', '" & sData & "')
                                                                                                     On conflict(rYear, rMonthDay, rJyoCD, rKaiji, rNichiji, rRaceNum)
                                                                                                     do update
                                                                                                     set
-                                                                                                    (rYear, rMonthDay, rJyoCD, rKaiji, rNichiji, rRaceNum, RACE) = ('" & readerA("rYear") & "', '" & readerA("rMonthDay") & "', '" & readerA("rJyoCD") & "', '" & readerA("rKaiji") & "', '" & readerA("rNichiji") & "', '" & readerA("rRaceNum") & "', '" & sPKey & "')"
+                                                                                                    (rYear, rMonthDay, rJyoCD, rKaiji, rNichiji, rRaceNum, RACE) = ('" & readerA("rYear") & "', '" & readerA("rMonthDay") & "', '" & readerA("rJyoCD") & "', '" & readerA("rKaiji") & "', '" & readerA("rNichiji") & "', '" & readerA("rRaceNum") & "', '" & sData & "')"
                                                 com.ExecuteNonQuery()
                                             ElseIf SCob = "0" Then
                                                 'つまり取消又は中止だったらデータがあっても削除する
@@ -807,9 +807,9 @@ Public Class Form1
                                             End If
                                         End If
                                         sKey = readerA("rPkey")
-                                        sPKey = Nothing
+                                        sData = Nothing
                                         SCob = Nothing
-                                        sPKey2 = Nothing
+                                        sPKey = Nothing
                                     End While
                                 Else
                                     Call PrintOut("登録すべきレースデータはありませんでした。" & vbCrLf)
@@ -871,29 +871,29 @@ Public Class Form1
 
                                 If readerA.HasRows Then
                                     Dim sKey As String
-                                    Dim sPKey As String
+                                    Dim sData As String
 
                                     sKey = "abc"
                                     While readerA.Read()
-                                        sPKey = CType(readerA("UMA_RACE"), String)
-                                        If sPKey.IndexOf("'"c) > -1 Then
-                                            sPKey = sPKey.Replace("'", "''")
+                                        sData = CType(readerA("UMA_RACE"), String)
+                                        If sData.IndexOf("'"c) > -1 Then
+                                            sData = sData.Replace("'", "''")
                                         End If
                                         Dim data() As String
-                                        data = sPKey.Split(","c)
+                                        data = sData.Split(","c)
                                         Dim SCob As String
                                         SCob = data(1)
-                                        Dim sPKey2 As String
-                                        sPKey2 = readerA("Pkey")
+                                        Dim sPKey As String
+                                        sPKey = readerA("Pkey")
 
-                                        If sKey <> sPKey2 Then
+                                        If sKey <> sPKey Then
                                             If SCob <> "0" Then
                                                 com.CommandText = "INSERT INTO UMA_RACE (Year, MonthDay, JyoCD, Kaiji, Nichiji, RaceNum, Umaban, KettoNum, UMA_RACE) 
-                                                                                                    VALUES('" & readerA("Year") & "', '" & readerA("MonthDay") & "', '" & readerA("JyoCD") & "', '" & readerA("Kaiji") & "', '" & readerA("Nichiji") & "', '" & readerA("RaceNum") & "', '" & readerA("Umaban") & "', '" & readerA("KettoNum") & "', '" & sPKey & "')
+                                                                                                    VALUES('" & readerA("Year") & "', '" & readerA("MonthDay") & "', '" & readerA("JyoCD") & "', '" & readerA("Kaiji") & "', '" & readerA("Nichiji") & "', '" & readerA("RaceNum") & "', '" & readerA("Umaban") & "', '" & readerA("KettoNum") & "', '" & sData & "')
                                                                                                     On conflict(Year, MonthDay, JyoCD, Kaiji, Nichiji, RaceNum, Umaban, KettoNum)
                                                                                                     do update
                                                                                                     set
-                                                                                                    (Year, MonthDay, JyoCD, Kaiji, Nichiji, RaceNum, Umaban, KettoNum, UMA_RACE) = ('" & readerA("Year") & "', '" & readerA("MonthDay") & "', '" & readerA("JyoCD") & "', '" & readerA("Kaiji") & "', '" & readerA("Nichiji") & "', '" & readerA("RaceNum") & "', '" & readerA("Umaban") & "', '" & readerA("KettoNum") & "', '" & sPKey & "')"
+                                                                                                    (Year, MonthDay, JyoCD, Kaiji, Nichiji, RaceNum, Umaban, KettoNum, UMA_RACE) = ('" & readerA("Year") & "', '" & readerA("MonthDay") & "', '" & readerA("JyoCD") & "', '" & readerA("Kaiji") & "', '" & readerA("Nichiji") & "', '" & readerA("RaceNum") & "', '" & readerA("Umaban") & "', '" & readerA("KettoNum") & "', '" & sData & "')"
                                                 com.ExecuteNonQuery()
                                             ElseIf SCob = "0" Then
                                                 'つまり取消又は中止だったらデータがあっても削除する
@@ -902,9 +902,9 @@ Public Class Form1
                                             End If
                                         End If
                                         sKey = readerA("Pkey")
-                                        sPKey = Nothing
+                                        sData = Nothing
                                         SCob = Nothing
-                                        sPKey2 = Nothing
+                                        sPKey = Nothing
                                     End While
                                 Else
                                     Call PrintOut("登録すべき馬データはありませんでした。" & vbCrLf)
@@ -1500,29 +1500,29 @@ Public Class Form1
 
                                 If readerB.HasRows Then
                                     Dim sKey As String
-                                    Dim sPKey As String
+                                    Dim sData As String
 
                                     sKey = "abc"
                                     While readerB.Read()
-                                        sPKey = CType(readerB("RACE"), String)
-                                        If sPKey.IndexOf("'"c) > -1 Then
-                                            sPKey = sPKey.Replace("'", "''")
+                                        sData = CType(readerB("RACE"), String)
+                                        If sData.IndexOf("'"c) > -1 Then
+                                            sData = sData.Replace("'", "''")
                                         End If
                                         Dim data() As String
-                                        data = sPKey.Split(","c)
+                                        data = sData.Split(","c)
                                         Dim SCob As String
                                         SCob = data(1)
-                                        Dim sPKey2 As String
-                                        sPKey2 = readerB("tuPkey")
+                                        Dim sPKey As String
+                                        sPKey = readerB("tuPkey")
 
-                                        If sKey <> sPKey2 Then
+                                        If sKey <> sPKey Then
                                             If SCob <> "0" Then
                                                 comA.CommandText = "INSERT INTO Toku (tPkey, tuPkey, tMdd, tYear, tMonthDay, tJyoCD, tKaiji, tNichiji, tRaceNum, KettoNum, RACE) 
-                                                                                                    VALUES('" & readerB("tPkey") & "', '" & readerB("tuPkey") & "', '" & readerB("tMdd") & "', '" & readerB("tYear") & "', '" & readerB("tMonthDay") & "', '" & readerB("tJyoCD") & "', '" & readerB("tKaiji") & "', '" & readerB("tNichiji") & "', '" & readerB("tRaceNum") & "', '" & readerB("KettoNum") & "', '" & sPKey & "')
+                                                                                                    VALUES('" & readerB("tPkey") & "', '" & readerB("tuPkey") & "', '" & readerB("tMdd") & "', '" & readerB("tYear") & "', '" & readerB("tMonthDay") & "', '" & readerB("tJyoCD") & "', '" & readerB("tKaiji") & "', '" & readerB("tNichiji") & "', '" & readerB("tRaceNum") & "', '" & readerB("KettoNum") & "', '" & sData & "')
                                                                                                     On conflict(tYear, tMonthDay, tJyoCD, tKaiji, tNichiji, tRaceNum, KettoNum)
                                                                                                     do update
                                                                                                     set
-                                                                                                    (tPkey, tuPkey, tMdd, tYear, tMonthDay, tJyoCD, tKaiji, tNichiji, tRaceNum, KettoNum, RACE) = ('" & readerB("tPkey") & "', '" & readerB("tuPkey") & "', '" & readerB("tMdd") & "', '" & readerB("tYear") & "', '" & readerB("tMonthDay") & "', '" & readerB("tJyoCD") & "', '" & readerB("tKaiji") & "', '" & readerB("tNichiji") & "', '" & readerB("tRaceNum") & "', '" & readerB("KettoNum") & "', '" & sPKey & "')"
+                                                                                                    (tPkey, tuPkey, tMdd, tYear, tMonthDay, tJyoCD, tKaiji, tNichiji, tRaceNum, KettoNum, RACE) = ('" & readerB("tPkey") & "', '" & readerB("tuPkey") & "', '" & readerB("tMdd") & "', '" & readerB("tYear") & "', '" & readerB("tMonthDay") & "', '" & readerB("tJyoCD") & "', '" & readerB("tKaiji") & "', '" & readerB("tNichiji") & "', '" & readerB("tRaceNum") & "', '" & readerB("KettoNum") & "', '" & sData & "')"
                                                 comA.ExecuteNonQuery()
 
                                             ElseIf SCob = "0" Then
@@ -1533,9 +1533,9 @@ Public Class Form1
 
                                         End If
                                         sKey = readerB("tuPkey")
-                                        sPKey = Nothing
+                                        sData = Nothing
                                         SCob = Nothing
-                                        sPKey2 = Nothing
+                                        sPKey = Nothing
                                     End While
                                 Else
                                     Call PrintOut("登録すべきデータはありませんでした。" & vbCrLf)
@@ -2051,31 +2051,31 @@ Public Class Form1
                             Using readerA As SQLiteDataReader = comA.ExecuteReader()
                                 If readerA.HasRows Then
                                     Dim sKey As String
-                                    Dim sPKey As String
+                                    Dim sData As String
 
                                     sKey = "abc"
                                     While readerA.Read()
-                                        sPKey = CType(readerA("RACE"), String)
-                                        If sPKey.IndexOf("'"c) > -1 Then
-                                            sPKey = sPKey.Replace("'", "''")
+                                        sData = CType(readerA("RACE"), String)
+                                        If sData.IndexOf("'"c) > -1 Then
+                                            sData = sData.Replace("'", "''")
                                         End If
                                         Dim data() As String
-                                        data = sPKey.Split(","c)
+                                        data = sData.Split(","c)
                                         Dim SCob As String
                                         SCob = data(1)
-                                        Dim sPKey2 As String
-                                        sPKey2 = readerA("rPkey")
+                                        Dim sPKey As String
+                                        sPKey = readerA("rPkey")
 
                                         '前回と今回のキーが違う場合登録処理（前回と同一の場合（昔のデータ）は上書きされるため登録不要）
-                                        If sKey <> sPKey2 Then
+                                        If sKey <> sPKey Then
 
                                             If SCob <> "0" Then
                                                 com.CommandText = "INSERT INTO RACEs (rYear, rMonthDay, rJyoCD, rKaiji, rNichiji, rRaceNum, RACE) 
-                                                                                                    VALUES('" & readerA("rYear") & "', '" & readerA("rMonthDay") & "', '" & readerA("rJyoCD") & "', '" & readerA("rKaiji") & "', '" & readerA("rNichiji") & "', '" & readerA("rRaceNum") & "', '" & sPKey & "')
+                                                                                                    VALUES('" & readerA("rYear") & "', '" & readerA("rMonthDay") & "', '" & readerA("rJyoCD") & "', '" & readerA("rKaiji") & "', '" & readerA("rNichiji") & "', '" & readerA("rRaceNum") & "', '" & sData & "')
                                                                                                     On conflict(rYear, rMonthDay, rJyoCD, rKaiji, rNichiji, rRaceNum)
                                                                                                     do update
                                                                                                     set
-                                                                                                    (rYear, rMonthDay, rJyoCD, rKaiji, rNichiji, rRaceNum, RACE) = ('" & readerA("rYear") & "', '" & readerA("rMonthDay") & "', '" & readerA("rJyoCD") & "', '" & readerA("rKaiji") & "', '" & readerA("rNichiji") & "', '" & readerA("rRaceNum") & "', '" & sPKey & "')"
+                                                                                                    (rYear, rMonthDay, rJyoCD, rKaiji, rNichiji, rRaceNum, RACE) = ('" & readerA("rYear") & "', '" & readerA("rMonthDay") & "', '" & readerA("rJyoCD") & "', '" & readerA("rKaiji") & "', '" & readerA("rNichiji") & "', '" & readerA("rRaceNum") & "', '" & sData & "')"
                                                 com.ExecuteNonQuery()
                                             ElseIf SCob = "0" Then
                                                 'つまり取消又は中止だったらデータがあっても削除する
@@ -2084,9 +2084,9 @@ Public Class Form1
                                             End If
                                         End If
                                         sKey = readerA("rPkey")
-                                        sPKey = Nothing
+                                        sData = Nothing
                                         SCob = Nothing
-                                        sPKey2 = Nothing
+                                        sPKey = Nothing
                                     End While
                                 Else
                                     Call PrintOut("登録すべきレースデータはありませんでした。" & vbCrLf)
@@ -2150,29 +2150,29 @@ Public Class Form1
 
                                 If readerA.HasRows Then
                                     Dim sKey As String
-                                    Dim sPKey As String
+                                    Dim sData As String
 
                                     sKey = "abc"
                                     While readerA.Read()
-                                        sPKey = CType(readerA("UMA_RACE"), String)
-                                        If sPKey.IndexOf("'"c) > -1 Then
-                                            sPKey = sPKey.Replace("'", "''")
+                                        sData = CType(readerA("UMA_RACE"), String)
+                                        If sData.IndexOf("'"c) > -1 Then
+                                            sData = sData.Replace("'", "''")
                                         End If
                                         Dim data() As String
-                                        data = sPKey.Split(","c)
+                                        data = sData.Split(","c)
                                         Dim SCob As String
                                         SCob = data(1)
-                                        Dim sPKey2 As String
-                                        sPKey2 = readerA("Pkey")
+                                        Dim sPKey As String
+                                        sPKey = readerA("Pkey")
 
-                                        If sKey <> sPKey2 Then
+                                        If sKey <> sPKey Then
                                             If SCob <> "0" Then
                                                 com.CommandText = "INSERT INTO UMA_RACEs (Year, MonthDay, JyoCD, Kaiji, Nichiji, RaceNum, Umaban, KettoNum, UMA_RACE) 
-                                                                                                    VALUES('" & readerA("Year") & "', '" & readerA("MonthDay") & "', '" & readerA("JyoCD") & "', '" & readerA("Kaiji") & "', '" & readerA("Nichiji") & "', '" & readerA("RaceNum") & "', '" & readerA("Umaban") & "', '" & readerA("KettoNum") & "', '" & sPKey & "')
+                                                                                                    VALUES('" & readerA("Year") & "', '" & readerA("MonthDay") & "', '" & readerA("JyoCD") & "', '" & readerA("Kaiji") & "', '" & readerA("Nichiji") & "', '" & readerA("RaceNum") & "', '" & readerA("Umaban") & "', '" & readerA("KettoNum") & "', '" & sData & "')
                                                                                                     On conflict(Year, MonthDay, JyoCD, Kaiji, Nichiji, RaceNum, Umaban, KettoNum)
                                                                                                     do update
                                                                                                     set
-                                                                                                    (Year, MonthDay, JyoCD, Kaiji, Nichiji, RaceNum, Umaban, KettoNum, UMA_RACE) = ('" & readerA("Year") & "', '" & readerA("MonthDay") & "', '" & readerA("JyoCD") & "', '" & readerA("Kaiji") & "', '" & readerA("Nichiji") & "', '" & readerA("RaceNum") & "', '" & readerA("Umaban") & "', '" & readerA("KettoNum") & "', '" & sPKey & "')"
+                                                                                                    (Year, MonthDay, JyoCD, Kaiji, Nichiji, RaceNum, Umaban, KettoNum, UMA_RACE) = ('" & readerA("Year") & "', '" & readerA("MonthDay") & "', '" & readerA("JyoCD") & "', '" & readerA("Kaiji") & "', '" & readerA("Nichiji") & "', '" & readerA("RaceNum") & "', '" & readerA("Umaban") & "', '" & readerA("KettoNum") & "', '" & sData & "')"
                                                 com.ExecuteNonQuery()
                                             ElseIf SCob = "0" Then
                                                 'つまり取消又は中止だったらデータがあっても削除する
@@ -2181,9 +2181,9 @@ Public Class Form1
                                             End If
                                         End If
                                         sKey = readerA("Pkey")
-                                        sPKey = Nothing
+                                        sData = Nothing
                                         SCob = Nothing
-                                        sPKey2 = Nothing
+                                        sPKey = Nothing
                                     End While
                                 Else
                                     Call PrintOut("登録すべき馬データはありませんでした。" & vbCrLf)

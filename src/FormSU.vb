@@ -387,7 +387,7 @@ Public Class FormSU
     ''' </summary>
     Sub JVReading()
         Dim raceInfo As New JVLink_Stluct.JV_RA_RACE
-        Dim seNum As New JVLink_Stluct.JV_SE_RACE_UMA
+        Dim umaInfo As New JVLink_Stluct.JV_SE_RACE_UMA
         Try
             Dim readbuffer(0) As Byte         '読込みバッファ
             Dim ret As Integer              'フェンクション戻り値
@@ -474,25 +474,25 @@ Public Class FormSU
                                     End If
 
                                 ElseIf Mid(buff, 1, 2) = "SE" Then
-                                    seNum.SetData(buff)
+                                    umaInfo.SetData(buff)
 
-                                    If seNum.head.DataKubun <> "1" Then
+                                    If umaInfo.head.DataKubun <> "1" Then
 
                                         command.CommandText = "INSERT INTO UMA_RACEk (Pkey, Mdd, Year, MonthDay, JyoCD, Kaiji, Nichiji, RaceNum, Umaban, KettoNum, UMA_RACE) VALUES(@Pkey, @Mdd, @Year, @MonthDay, @JyoCD, @Kaiji, @Nichiji, @RaceNum, @Umaban, @KettoNum, @UMA_RACE)"
                                         command.Parameters.Clear()
                                         ' A runner key adds Umaban and KettoNum to the race key,
                                         ' so each runner in a race is deduplicated separately.
-                                        command.Parameters.AddWithValue("@Pkey", seNum.id.Year & seNum.id.MonthDay & seNum.id.JyoCD & seNum.id.Kaiji & seNum.id.Nichiji & seNum.id.RaceNum & seNum.Umaban & seNum.KettoNum)
-                                        command.Parameters.AddWithValue("@Mdd", seNum.head.MakeDate.Year & seNum.head.MakeDate.Month & seNum.head.MakeDate.Day)
-                                        command.Parameters.AddWithValue("@Year", seNum.id.Year)
-                                        command.Parameters.AddWithValue("@MonthDay", seNum.id.MonthDay)
-                                        command.Parameters.AddWithValue("@JyoCD", seNum.id.JyoCD)
-                                        command.Parameters.AddWithValue("@Kaiji", seNum.id.Kaiji)
-                                        command.Parameters.AddWithValue("@Nichiji", seNum.id.Nichiji)
-                                        command.Parameters.AddWithValue("@RaceNum", seNum.id.RaceNum)
-                                        command.Parameters.AddWithValue("@Umaban", seNum.Umaban)
-                                        command.Parameters.AddWithValue("@KettoNum", seNum.KettoNum)
-                                        command.Parameters.AddWithValue("@UMA_RACE", seNum.head.RecordSpec & "," & seNum.head.DataKubun & "," & seNum.head.MakeDate.Year & seNum.head.MakeDate.Month & seNum.head.MakeDate.Day & "," & seNum.id.Year & "," & seNum.id.MonthDay & "," & seNum.id.JyoCD & "," & seNum.id.Kaiji & "," & seNum.id.Nichiji & "," & seNum.id.RaceNum & "," & seNum.Wakuban & "," & seNum.Umaban & "," & seNum.KettoNum & "," & seNum.Bamei & "," & seNum.UmaKigoCD & "," & seNum.SexCD & "," & seNum.HinsyuCD & "," & seNum.KeiroCD & "," & seNum.Barei & "," & seNum.TozaiCD & "," & seNum.ChokyosiCode & "," & seNum.ChokyosiRyakusyo & "," & seNum.BanusiCode & "," & seNum.BanusiName & "," & seNum.Fukusyoku & "," & seNum.reserved1 & "," & seNum.Futan & "," & seNum.FutanBefore & "," & seNum.Blinker & "," & seNum.reserved2 & "," & seNum.KisyuCode & "," & seNum.KisyuCodeBefore & "," & seNum.KisyuRyakusyo & "," & seNum.KisyuRyakusyoBefore & "," & seNum.MinaraiCD & "," & seNum.MinaraiCDBefore & "," & seNum.BaTaijyu & "," & seNum.ZogenFugo & "," & seNum.ZogenSa & "," & seNum.IJyoCD & "," & seNum.NyusenJyuni & "," & seNum.KakuteiJyuni & "," & seNum.DochakuKubun & "," & seNum.DochakuTosu & "," & seNum.Time & "," & seNum.ChakusaCD & "," & seNum.ChakusaCDP & "," & seNum.ChakusaCDPP & "," & seNum.Jyuni1c & "," & seNum.Jyuni2c & "," & seNum.Jyuni3c & "," & seNum.Jyuni4c & "," & seNum.Odds & "," & seNum.Ninki & "," & seNum.Honsyokin & "," & seNum.Fukasyokin & "," & seNum.reserved3 & "," & seNum.reserved4 & "," & seNum.HaronTimeL4 & "," & seNum.HaronTimeL3 & "," & seNum.ChakuUmaInfo(0).KettoNum & "," & seNum.ChakuUmaInfo(0).Bamei & "," & seNum.ChakuUmaInfo(1).KettoNum & "," & seNum.ChakuUmaInfo(1).Bamei & "," & seNum.ChakuUmaInfo(2).KettoNum & "," & seNum.ChakuUmaInfo(2).Bamei & "," & seNum.TimeDiff & "," & seNum.RecordUpKubun & "," & seNum.DMKubun & "," & seNum.DMTime & "," & seNum.DMGosaP & "," & seNum.DMGosaM & "," & seNum.DMJyuni & "," & seNum.KyakusituKubun)
+                                        command.Parameters.AddWithValue("@Pkey", umaInfo.id.Year & umaInfo.id.MonthDay & umaInfo.id.JyoCD & umaInfo.id.Kaiji & umaInfo.id.Nichiji & umaInfo.id.RaceNum & umaInfo.Umaban & umaInfo.KettoNum)
+                                        command.Parameters.AddWithValue("@Mdd", umaInfo.head.MakeDate.Year & umaInfo.head.MakeDate.Month & umaInfo.head.MakeDate.Day)
+                                        command.Parameters.AddWithValue("@Year", umaInfo.id.Year)
+                                        command.Parameters.AddWithValue("@MonthDay", umaInfo.id.MonthDay)
+                                        command.Parameters.AddWithValue("@JyoCD", umaInfo.id.JyoCD)
+                                        command.Parameters.AddWithValue("@Kaiji", umaInfo.id.Kaiji)
+                                        command.Parameters.AddWithValue("@Nichiji", umaInfo.id.Nichiji)
+                                        command.Parameters.AddWithValue("@RaceNum", umaInfo.id.RaceNum)
+                                        command.Parameters.AddWithValue("@Umaban", umaInfo.Umaban)
+                                        command.Parameters.AddWithValue("@KettoNum", umaInfo.KettoNum)
+                                        command.Parameters.AddWithValue("@UMA_RACE", umaInfo.head.RecordSpec & "," & umaInfo.head.DataKubun & "," & umaInfo.head.MakeDate.Year & umaInfo.head.MakeDate.Month & umaInfo.head.MakeDate.Day & "," & umaInfo.id.Year & "," & umaInfo.id.MonthDay & "," & umaInfo.id.JyoCD & "," & umaInfo.id.Kaiji & "," & umaInfo.id.Nichiji & "," & umaInfo.id.RaceNum & "," & umaInfo.Wakuban & "," & umaInfo.Umaban & "," & umaInfo.KettoNum & "," & umaInfo.Bamei & "," & umaInfo.UmaKigoCD & "," & umaInfo.SexCD & "," & umaInfo.HinsyuCD & "," & umaInfo.KeiroCD & "," & umaInfo.Barei & "," & umaInfo.TozaiCD & "," & umaInfo.ChokyosiCode & "," & umaInfo.ChokyosiRyakusyo & "," & umaInfo.BanusiCode & "," & umaInfo.BanusiName & "," & umaInfo.Fukusyoku & "," & umaInfo.reserved1 & "," & umaInfo.Futan & "," & umaInfo.FutanBefore & "," & umaInfo.Blinker & "," & umaInfo.reserved2 & "," & umaInfo.KisyuCode & "," & umaInfo.KisyuCodeBefore & "," & umaInfo.KisyuRyakusyo & "," & umaInfo.KisyuRyakusyoBefore & "," & umaInfo.MinaraiCD & "," & umaInfo.MinaraiCDBefore & "," & umaInfo.BaTaijyu & "," & umaInfo.ZogenFugo & "," & umaInfo.ZogenSa & "," & umaInfo.IJyoCD & "," & umaInfo.NyusenJyuni & "," & umaInfo.KakuteiJyuni & "," & umaInfo.DochakuKubun & "," & umaInfo.DochakuTosu & "," & umaInfo.Time & "," & umaInfo.ChakusaCD & "," & umaInfo.ChakusaCDP & "," & umaInfo.ChakusaCDPP & "," & umaInfo.Jyuni1c & "," & umaInfo.Jyuni2c & "," & umaInfo.Jyuni3c & "," & umaInfo.Jyuni4c & "," & umaInfo.Odds & "," & umaInfo.Ninki & "," & umaInfo.Honsyokin & "," & umaInfo.Fukasyokin & "," & umaInfo.reserved3 & "," & umaInfo.reserved4 & "," & umaInfo.HaronTimeL4 & "," & umaInfo.HaronTimeL3 & "," & umaInfo.ChakuUmaInfo(0).KettoNum & "," & umaInfo.ChakuUmaInfo(0).Bamei & "," & umaInfo.ChakuUmaInfo(1).KettoNum & "," & umaInfo.ChakuUmaInfo(1).Bamei & "," & umaInfo.ChakuUmaInfo(2).KettoNum & "," & umaInfo.ChakuUmaInfo(2).Bamei & "," & umaInfo.TimeDiff & "," & umaInfo.RecordUpKubun & "," & umaInfo.DMKubun & "," & umaInfo.DMTime & "," & umaInfo.DMGosaP & "," & umaInfo.DMGosaM & "," & umaInfo.DMJyuni & "," & umaInfo.KyakusituKubun)
                                         command.ExecuteNonQuery()
                                     End If
 
