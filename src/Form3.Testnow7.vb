@@ -145,15 +145,15 @@ Partial Public Class Form3
             Dim dr3 As DataRow
             For Each dr In dt.Rows
 
-                Dim RACE As String = dr("pRACE")
+                Dim pRACE As String = dr("pRACE")
                 ' Apostrophes are doubled before splitting, so any field holding one carries ''
                 ' into the grid, the CSV and the sheet.
-                If RACE.IndexOf("'"c) > -1 Then
-                    RACE = RACE.Replace("'", "''")
+                If pRACE.IndexOf("'"c) > -1 Then
+                    pRACE = pRACE.Replace("'", "''")
                 End If
                 ' Every index below is a fixed field position, so the split relies on no field
                 ' value containing a comma.
-                Dim mpRACE() As String = RACE.Split(","c)
+                Dim mpRACE() As String = pRACE.Split(","c)
 
                 Dim pUMA_RACE As String = dr("pUMA_RACE")
                 If pUMA_RACE.IndexOf("'"c) > -1 Then
@@ -166,15 +166,15 @@ Partial Public Class Form3
                     UMA_RACE = UMA_RACE.Replace("'", "''")
                 End If
                 Dim mUMA_RACE() As String = UMA_RACE.Split(","c)
-                Dim RACE3 As String = dr("RACE")
-                If RACE3.IndexOf("'"c) > -1 Then
-                    RACE3 = RACE3.Replace("'", "''")
+                Dim RACE As String = dr("RACE")
+                If RACE.IndexOf("'"c) > -1 Then
+                    RACE = RACE.Replace("'", "''")
                 End If
-                Dim m_RACE3() As String = RACE3.Split(","c)
+                Dim mRACE() As String = RACE.Split(","c)
                 Dim Hinshu_code As String = ""
                 ' The code is the second character of field 25 after trailing spaces are trimmed.
                 ' An unknown value becomes "er" instead of stopping the run.
-                Dim Ubakei As String = Microsoft.VisualBasic.Mid(m_RACE3(25).TrimEnd(), 2, 1)
+                Dim Ubakei As String = Microsoft.VisualBasic.Mid(mRACE(25).TrimEnd(), 2, 1)
                 Select Case Ubakei
                     Case "4"
                         Ubakei = "牡牝"
@@ -219,7 +219,7 @@ Partial Public Class Form3
                 End If
                 ' The class name comes from code table 2005 in form "2", with the characters ラ and
                 ' 害 removed.
-                Dim clas As String = objCodeConv.GetCodeName("2005", m_RACE3(24), "2")
+                Dim clas As String = objCodeConv.GetCodeName("2005", mRACE(24), "2")
                 clas = clas.Replace("ラ", "")
                 clas = clas.Replace("害", "")
 
@@ -300,22 +300,22 @@ Partial Public Class Form3
                 dr3("rNo") = dr("rNo")
                 dr3("rrNo") = dr("rrNo")
 
-                dr3("年") = m_RACE3(3)
-                dr3("月日") = m_RACE3(4)
+                dr3("年") = mRACE(3)
+                dr3("月日") = mRACE(4)
 
-                dr3("回") = m_RACE3(6)
-                dr3("場") = objCodeConv.GetCodeName("2001", m_RACE3(5), "3")
-                dr3("日目") = m_RACE3(7)
-                dr3("天候") = objCodeConv.GetCodeName("2011", m_RACE3(64), "1")
-                dr3("Rn") = m_RACE3(8)
-                dr3("レース名") = m_RACE3(11).TrimEnd()
+                dr3("回") = mRACE(6)
+                dr3("場") = objCodeConv.GetCodeName("2001", mRACE(5), "3")
+                dr3("日目") = mRACE(7)
+                dr3("天候") = objCodeConv.GetCodeName("2011", mRACE(64), "1")
+                dr3("Rn") = mRACE(8)
+                dr3("レース名") = mRACE(11).TrimEnd()
                 dr3("競争種") = clas
-                dr3("重") = Microsoft.VisualBasic.Left(objCodeConv.GetCodeName("2008", m_RACE3(26), "1"), 1)
+                dr3("重") = Microsoft.VisualBasic.Left(objCodeConv.GetCodeName("2008", mRACE(26), "1"), 1)
 
                 dr3("Kurasu") = Kurasu
                 dr3("KN") = dr("KurasuNo")
                 dr3("性制") = Ubakei
-                dr3("頭") = m_RACE3(61)
+                dr3("頭") = mRACE(61)
                 dr3("枠") = mUMA_RACE(9)
                 dr3("番") = mUMA_RACE(10)
                 dr3("オッズ") = hyoujitansho2
@@ -325,10 +325,10 @@ Partial Public Class Form3
                 dr3("騎手") = mUMA_RACE(31)
                 dr3("斤量") = hyojikinryo2
 
-                dr3("距離") = m_RACE3(33)
+                dr3("距離") = mRACE(33)
 
-                dr3("馬場siba") = objCodeConv.GetCodeName("2010", m_RACE3(65), "1")
-                dr3("馬場da") = objCodeConv.GetCodeName("2010", m_RACE3(66), "1")
+                dr3("馬場siba") = objCodeConv.GetCodeName("2010", mRACE(65), "1")
+                dr3("馬場da") = objCodeConv.GetCodeName("2010", mRACE(66), "1")
 
                 dr3("タイム") = mUMA_RACE(43)
                 dr3("タイム差") = itimedecimal
@@ -337,10 +337,10 @@ Partial Public Class Form3
                 dr3("2c") = mUMA_RACE(48)
                 dr3("3c") = mUMA_RACE(49)
                 dr3("4c") = mUMA_RACE(50)
-                dr3("前半3F") = m_RACE3(93)
-                dr3("後半3F") = m_RACE3(95)
-                dr3("前半4F") = m_RACE3(94)
-                dr3("後半4F") = m_RACE3(96)
+                dr3("前半3F") = mRACE(93)
+                dr3("後半3F") = mRACE(95)
+                dr3("前半4F") = mRACE(94)
+                dr3("後半4F") = mRACE(96)
                 dr3("上り4") = mUMA_RACE(57)
                 dr3("上り3") = mUMA_RACE(58)
                 dr3("馬体重") = mUMA_RACE(35)
@@ -416,7 +416,7 @@ OWA:
             Dim file As New StreamWriter(filePath, False, enc)
 
             Dim colCount As Integer = dt3.Columns.Count
-            Dim bColon As Integer = colCount - 1
+            Dim LastColIndex As Integer = colCount - 1
 
             Dim i As Integer
 
@@ -429,7 +429,7 @@ OWA:
                 colName = """" + colName + """"
                 file.Write(colName)
                 ' A comma follows every column but the last, and each line ends with CRLF.
-                If bColon > i Then
+                If LastColIndex > i Then
                     file.Write(","c)
                 End If
             Next i
@@ -445,7 +445,7 @@ OWA:
 
                     row = """" + row + """"
                     file.Write(row)
-                    If bColon > i Then
+                    If LastColIndex > i Then
                         file.Write(","c)
                     End If
                 Next i

@@ -47,9 +47,9 @@ Partial Public Class Form5
                     For Each row As DataRow In dtb.Rows
                         ' These direct casts throw on a DBNull cell, which abandons the whole run.
                         ' The fields read with ToString become "" instead.
-                        Dim RACE As String = row.Item("pRACE")
-                        Dim UMA_RACE As String = row.Item("pUMA_RACE")
-                        Dim UMA_RACEs As String = row.Item("UMA_RACE")
+                        Dim pRACE As String = row.Item("pRACE")
+                        Dim pUMA_RACE As String = row.Item("pUMA_RACE")
+                        Dim UMA_RACE As String = row.Item("UMA_RACE")
 
                         Dim dtc As New DataTable
 
@@ -77,12 +77,12 @@ Partial Public Class Form5
                         ' and only the first is stored.
                         For Each rows As DataRow In dtc.Rows
 
-                            Dim RAC As String = rows.Item("RACE")
+                            Dim RACE As String = rows.Item("RACE")
 
                             ' The stored race text is comma separated. Field 22 holds the grade
                             ' code and field 31 the condition code. A record with fewer than 32
                             ' fields throws here and ends the run uncommitted.
-                            Dim ipty As String() = (RAC.Split(","))
+                            Dim ipty As String() = (RACE.Split(","))
                             Dim KurasuNo As String
                             Dim Kur As String = ipty(22)
                             Dim Kur2 As String = ipty(31)
@@ -262,8 +262,8 @@ Partial Public Class Form5
                             cmd.Parameters.AddWithValue("@pRaceNum", row.Item("pRaceNum").ToString())
                             cmd.Parameters.AddWithValue("@pUmaban", row.Item("pUmaban").ToString())
                             cmd.Parameters.AddWithValue("@pKettoNum", row.Item("pKettoNum").ToString())
-                            cmd.Parameters.AddWithValue("@pUMA_RACE", UMA_RACE)
-                            cmd.Parameters.AddWithValue("@pRACE", RACE)
+                            cmd.Parameters.AddWithValue("@pUMA_RACE", pUMA_RACE)
+                            cmd.Parameters.AddWithValue("@pRACE", pRACE)
                             cmd.Parameters.AddWithValue("@Year", row.Item("Year").ToString())
                             cmd.Parameters.AddWithValue("@MonthDay", row.Item("MonthDay").ToString())
                             cmd.Parameters.AddWithValue("@JyoCD", row.Item("JyoCD").ToString())
@@ -277,8 +277,8 @@ Partial Public Class Form5
                             cmd.Parameters.AddWithValue("@interval", row.Item("interval").ToString())
                             cmd.Parameters.AddWithValue("@Kurasu", Kur)
                             cmd.Parameters.AddWithValue("@KurasuNo", KurasuNo)
-                            cmd.Parameters.AddWithValue("@UMA_RACE", UMA_RACEs)
-                            cmd.Parameters.AddWithValue("@RACE", RAC)
+                            cmd.Parameters.AddWithValue("@UMA_RACE", UMA_RACE)
+                            cmd.Parameters.AddWithValue("@RACE", RACE)
                             cmd.ExecuteNonQuery()
                             ' swt must already exist, or this throws and ends the run. Characters
                             ' 4 to 8 of the elapsed TimeSpan text are minutes and seconds:
@@ -290,15 +290,15 @@ Partial Public Class Form5
                             ' open.
                             Application.DoEvents()
 
-                            RAC = Nothing
+                            RACE = Nothing
                             KurasuNo = Nothing
                             Kur = Nothing
                             Kur2 = Nothing
                         Next
 
-                        RACE = Nothing
+                        pRACE = Nothing
+                        pUMA_RACE = Nothing
                         UMA_RACE = Nothing
-                        UMA_RACEs = Nothing
 
                         dtc.Clear()
                         dtc.Dispose()

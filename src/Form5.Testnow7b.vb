@@ -26,10 +26,10 @@ Partial Public Class Form5
             Using Cn As New SQLite.SQLiteConnection("Data Source=sKakoJyu.db")
                 Cn.Open()
                 sql = "SELECT * FROM pUMA_RACEm ORDER BY pYear, pMonthDay, pUmaban, pKettoNum"
-                Dim cmd As New SQLiteDataAdapter(sql, Cn)
-                cmd.Fill(DS, "KORE")
+                Dim da As New SQLiteDataAdapter(sql, Cn)
+                da.Fill(DS, "KORE")
                 DT = DS.Tables("KORE")
-                cmd.Dispose()
+                da.Dispose()
             End Using
 
             Dim pDT As New DataTable
@@ -168,15 +168,15 @@ Partial Public Class Form5
             ' All field numbers below are positions in those split lists.
             For Each rows As DataRow In DT.Rows
 
-                Dim RACE As String = rows("pRACE")
+                Dim PRACE As String = rows("pRACE")
                 ' Quotes are doubled before the split, so any field that held ' is carried into
                 ' the table as ''.
-                If RACE.IndexOf("'"c) > -1 Then RACE = RACE.Replace("'", "''")
-                Dim lRACE() As String = RACE.Split(New Char() {","c})
+                If PRACE.IndexOf("'"c) > -1 Then PRACE = PRACE.Replace("'", "''")
+                Dim PraceLn() As String = PRACE.Split(New Char() {","c})
 
-                Dim UMARACE As String = rows("pUMA_RACE")
-                If UMARACE.IndexOf("'"c) > -1 Then UMARACE = UMARACE.Replace("'", "''")
-                Dim lUMARACE() As String = UMARACE.Split(New Char() {","c})
+                Dim PUma_RACE As String = rows("pUMA_RACE")
+                If PUma_RACE.IndexOf("'"c) > -1 Then PUma_RACE = PUma_RACE.Replace("'", "''")
+                Dim PUmaRaceLn() As String = PUma_RACE.Split(New Char() {","c})
 
                 Dim SERACE As String = rows("UMA_RACE")
                 If SERACE.IndexOf("'"c) > -1 Then SERACE = SERACE.Replace("'", "''")
@@ -206,7 +206,7 @@ Partial Public Class Form5
                         seibetu = "er"
                 End Select
                 Dim seibetu2 As String
-                Select Case Mid(lRACE(25).TrimEnd(), 2, 1)
+                Select Case Mid(PraceLn(25).TrimEnd(), 2, 1)
                     Case "4"
                         seibetu2 = "牡牝"
                     Case "2"
@@ -251,7 +251,7 @@ Partial Public Class Form5
                 Dim RN As String = objCodeConv.GetCodeName("2005", lrRACE(24), "2")
                 RN = RN.Replace("ラ", "")
                 RN = RN.Replace("害", "")
-                Dim RNS As String = objCodeConv.GetCodeName("2005", lRACE(24), "2")
+                Dim RNS As String = objCodeConv.GetCodeName("2005", PraceLn(24), "2")
                 RNS = RNS.Replace("ラ", "")
                 RNS = RNS.Replace("害", "")
 
@@ -283,7 +283,7 @@ Partial Public Class Form5
 
                 '比較
                 'オッズ
-                Dim Poddss As String = lUMARACE(51).Insert(3, ".")
+                Dim Poddss As String = PUmaRaceLn(51).Insert(3, ".")
                 Dim Podds As Decimal
                 If IsNumeric(Poddss) Then
                     Podds = CDec(Poddss)
@@ -292,7 +292,7 @@ Partial Public Class Form5
                     Exit Try
                 End If
                 '斤量
-                Dim Pkinn As String = lUMARACE(25).Insert(2, ".")
+                Dim Pkinn As String = PUmaRaceLn(25).Insert(2, ".")
                 Dim Pkin As Decimal
                 If IsNumeric(Pkinn) Then
                     Pkin = CDec(Pkinn)
@@ -302,7 +302,7 @@ Partial Public Class Form5
                 End If
 
                 'タイム
-                Dim Ptms As String = lUMARACE(65).Insert(3, ".")
+                Dim Ptms As String = PUmaRaceLn(65).Insert(3, ".")
                 Dim PTM As Decimal
                 If IsNumeric(Ptms) Then
                     PTM = CDec(Ptms)
@@ -313,9 +313,9 @@ Partial Public Class Form5
 
                 'レース名小さい括り
                 '重賞と条件クラスはGNO、賞金
-                Dim GOE As String = lRACE(22)
+                Dim GOE As String = PraceLn(22)
                 ' The prize code is compared as three-character text, so "1" does not match "001".
-                Dim SYOKIN As String = lRACE(31)
+                Dim SYOKIN As String = PraceLn(31)
                 Dim KNO As String
                 Select Case GOE
                     Case "A"
@@ -491,12 +491,12 @@ Partial Public Class Form5
 
                 Dim DR As DataRow = pDT.NewRow()
 
-                DR("Pi年") = lRACE(3)
-                DR("Pi月日") = lRACE(4)
-                DR("Piレース名") = lRACE(11).TrimEnd()
-                DR("Piグレード") = objCodeConv.GetCodeName("2003", lRACE(22), "1")
+                DR("Pi年") = PraceLn(3)
+                DR("Pi月日") = PraceLn(4)
+                DR("Piレース名") = PraceLn(11).TrimEnd()
+                DR("Piグレード") = objCodeConv.GetCodeName("2003", PraceLn(22), "1")
 
-                DR("馬名") = lUMARACE(12).TrimEnd()
+                DR("馬名") = PUmaRaceLn(12).TrimEnd()
                 ' Only the first character of the name is kept, while Pi性 stores the full name.
                 DR("性") = Strings.Left(objCodeConv.GetCodeName("2202", lSERACE(14), "1"), 1)
                 DR("齢") = lSERACE(17)
@@ -566,51 +566,51 @@ Partial Public Class Form5
                 DR("２重賞") = rows("Nizyu")
                 DR("GN重賞") = rows("GNzyu")
 
-                DR("Pi性") = objCodeConv.GetCodeName("2202", lUMARACE(14), "1")
-                DR("Pi齢") = lUMARACE(17)
+                DR("Pi性") = objCodeConv.GetCodeName("2202", PUmaRaceLn(14), "1")
+                DR("Pi齢") = PUmaRaceLn(17)
 
-                DR("Pi着") = lUMARACE(40)
+                DR("Pi着") = PUmaRaceLn(40)
                 DR("Piオッズ") = Podds
-                DR("Pi人") = lUMARACE(52)
-                DR("Pi回") = lRACE(6)
-                DR("Pi場") = objCodeConv.GetCodeName("2001", lRACE(5), "3")
-                DR("Pi日目") = lRACE(7)
-                DR("Pi天候") = objCodeConv.GetCodeName("2011", lRACE(64), "1")
-                DR("PiRn") = lRACE(8)
+                DR("Pi人") = PUmaRaceLn(52)
+                DR("Pi回") = PraceLn(6)
+                DR("Pi場") = objCodeConv.GetCodeName("2001", PraceLn(5), "3")
+                DR("Pi日目") = PraceLn(7)
+                DR("Pi天候") = objCodeConv.GetCodeName("2011", PraceLn(64), "1")
+                DR("PiRn") = PraceLn(8)
                 DR("Pi競争種") = RNS
-                DR("Pi重") = Strings.Left(objCodeConv.GetCodeName("2008", lRACE(26), "1"), 1)
+                DR("Pi重") = Strings.Left(objCodeConv.GetCodeName("2008", PraceLn(26), "1"), 1)
                 DR("PiKurasu") = GOE
                 DR("PiKN") = KNO
                 DR("Pi性制") = seibetu2
-                DR("Pi頭") = lRACE(61)
-                DR("Pi枠") = lUMARACE(9)
-                DR("Pi番") = lUMARACE(10)
-                DR("Pi騎手") = lUMARACE(31)
+                DR("Pi頭") = PraceLn(61)
+                DR("Pi枠") = PUmaRaceLn(9)
+                DR("Pi番") = PUmaRaceLn(10)
+                DR("Pi騎手") = PUmaRaceLn(31)
                 DR("Pi斤量") = Pkin
 
-                DR("Pi距離") = lRACE(33)
+                DR("Pi距離") = PraceLn(33)
 
-                DR("Pi馬場siba") = objCodeConv.GetCodeName("2010", lRACE(65), "1")
-                DR("Pi馬場da") = objCodeConv.GetCodeName("2010", lRACE(66), "1")
-                DR("Piタイム") = lUMARACE(43)
+                DR("Pi馬場siba") = objCodeConv.GetCodeName("2010", PraceLn(65), "1")
+                DR("Pi馬場da") = objCodeConv.GetCodeName("2010", PraceLn(66), "1")
+                DR("Piタイム") = PUmaRaceLn(43)
                 DR("Piタイム差") = PTM
-                DR("Pi着差") = objCodeConv.GetCodeName("2102", lUMARACE(44), "2")
+                DR("Pi着差") = objCodeConv.GetCodeName("2102", PUmaRaceLn(44), "2")
 
-                DR("Pi1c") = lUMARACE(47)
-                DR("Pi2c") = lUMARACE(48)
-                DR("Pi3c") = lUMARACE(49)
-                DR("Pi4c") = lUMARACE(50)
-                DR("Pi前半3F") = lRACE(93)
-                DR("Pi後半3F") = lRACE(95)
-                DR("Pi前半4F") = lRACE(94)
-                DR("Pi後半4F") = lRACE(96)
+                DR("Pi1c") = PUmaRaceLn(47)
+                DR("Pi2c") = PUmaRaceLn(48)
+                DR("Pi3c") = PUmaRaceLn(49)
+                DR("Pi4c") = PUmaRaceLn(50)
+                DR("Pi前半3F") = PraceLn(93)
+                DR("Pi後半3F") = PraceLn(95)
+                DR("Pi前半4F") = PraceLn(94)
+                DR("Pi後半4F") = PraceLn(96)
 
-                DR("Pi上り4") = lUMARACE(57)
-                DR("Pi上り3") = lUMARACE(58)
+                DR("Pi上り4") = PUmaRaceLn(57)
+                DR("Pi上り3") = PUmaRaceLn(58)
 
-                DR("Pi馬体重") = lUMARACE(35)
-                DR("Pi符号") = lUMARACE(36)
-                DR("Pi増減差") = lUMARACE(37)
+                DR("Pi馬体重") = PUmaRaceLn(35)
+                DR("Pi符号") = PUmaRaceLn(36)
+                DR("Pi増減差") = PUmaRaceLn(37)
 
                 DR("年馬名") = rows("nenBamei")
 
