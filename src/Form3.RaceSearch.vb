@@ -271,9 +271,9 @@ Partial Public Class Form3
     Private Sub Button4_Click(sender As Object, e As EventArgs) Handles Button4.Click
         ' SelectedRows returns a separate collection, so removing from Rows inside the loop is
         ' allowed. The new-row placeholder cannot be removed and is skipped.
-        For Each raw As DataGridViewRow In DataGridView1.SelectedRows
-            If raw.IsNewRow = False Then
-                DataGridView1.Rows.Remove(raw)
+        For Each row As DataGridViewRow In DataGridView1.SelectedRows
+            If row.IsNewRow = False Then
+                DataGridView1.Rows.Remove(row)
             End If
         Next
     End Sub

@@ -20,7 +20,7 @@ Partial Public Class Form3
                 Exit Sub
             End If
 
-            Dim nodat As Boolean
+            Dim hasData As Boolean
             Using Connection As New SQLiteConnection("Data Source=PiData.db")  'DB名を指定
 
 
@@ -29,16 +29,16 @@ Partial Public Class Form3
                 Using Command As SQLiteCommand = Connection.CreateCommand
 
                     Command.CommandText = "SELECT COUNT(*) FROM sqlite_master WHERE TYPE='table' AND name='pUMA_RACEur3'"
-                    ' nodat ends up True only when pUMA_RACEur3 exists and has at least one row.
+                    ' hasData ends up True only when pUMA_RACEur3 exists and has at least one row.
                     If Convert.ToInt32(Command.ExecuteScalar) > 0 Then
                         Command.CommandText = "SELECT COUNT(*) FROM pUMA_RACEur3"
                         If Convert.ToInt32(Command.ExecuteScalar) <> 0 Then
-                            nodat = True
+                            hasData = True
                         Else
-                            nodat = False
+                            hasData = False
                         End If
                     Else
-                        nodat = False
+                        hasData = False
                     End If
 
                 End Using
@@ -48,7 +48,7 @@ Partial Public Class Form3
 
 
             ' With no exportable rows the whole PiData.db file is deleted, not just the table.
-            If Not nodat Then
+            If Not hasData Then
                 System.IO.File.Delete(Application.StartupPath & "\PiData.db")
                 MessageBox.Show("データがありません。", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Buttyu()

@@ -162,7 +162,7 @@ Partial Public Class Form3
                                                        reader("Umaban") = dr("Umaban") And
                                                        reader("KettoNum") = dr("KettoNum") Then
 
-                                                        Dim TImes1 As Integer
+                                                        Dim Times1 As Integer
                                                         Dim ss As String
                                                         Dim Time15s As String
                                                         Dim Time25s As String
@@ -172,8 +172,8 @@ Partial Public Class Form3
 
                                                         If dr("Time") <> "0000" Then
 
-                                                            TImes1 = dr("Time").Substring(0, 1) * 600
-                                                            TImes1 = TImes1 + dr("Time").Substring(1, 3)
+                                                            Times1 = dr("Time").Substring(0, 1) * 600
+                                                            Times1 = Times1 + dr("Time").Substring(1, 3)
 
                                                             ' The st values fill strictly in order, so the first
                                                             ' one still at zero shows how many timed finishers
@@ -185,34 +185,34 @@ Partial Public Class Form3
                                                                 ' A runner ahead of the k-th finisher gets a
                                                                 ' negative gap, and the "0000" format keeps the
                                                                 ' minus sign, so -3 is written as "-0003".
-                                                                Time1s = TImes1 - st1
-                                                                Time2s = TImes1 - st2
-                                                                Time3s = TImes1 - st3
-                                                                Time4s = TImes1 - st4
-                                                                Time5s = TImes1 - st5
+                                                                Time1s = Times1 - st1
+                                                                Time2s = Times1 - st2
+                                                                Time3s = Times1 - st3
+                                                                Time4s = Times1 - st4
+                                                                Time5s = Times1 - st5
                                                             ElseIf st2 = 0 Then
-                                                                Time1s = TImes1 - st1
+                                                                Time1s = Times1 - st1
                                                                 Time2s = 9998
                                                                 Time3s = 9998
                                                                 Time4s = 9998
                                                                 Time5s = 9998
                                                             ElseIf st3 = 0 Then
-                                                                Time1s = TImes1 - st1
-                                                                Time2s = TImes1 - st2
+                                                                Time1s = Times1 - st1
+                                                                Time2s = Times1 - st2
                                                                 Time3s = 9998
                                                                 Time4s = 9998
                                                                 Time5s = 9998
                                                             ElseIf st4 = 0 Then
-                                                                Time1s = TImes1 - st1
-                                                                Time2s = TImes1 - st2
-                                                                Time3s = TImes1 - st3
+                                                                Time1s = Times1 - st1
+                                                                Time2s = Times1 - st2
+                                                                Time3s = Times1 - st3
                                                                 Time4s = 9998
                                                                 Time5s = 9998
                                                             ElseIf st5 = 0 Then
-                                                                Time1s = TImes1 - st1
-                                                                Time2s = TImes1 - st2
-                                                                Time3s = TImes1 - st3
-                                                                Time4s = TImes1 - st4
+                                                                Time1s = Times1 - st1
+                                                                Time2s = Times1 - st2
+                                                                Time3s = Times1 - st3
+                                                                Time4s = Times1 - st4
                                                                 Time5s = 9998
                                                             End If
 
@@ -272,7 +272,7 @@ Partial Public Class Form3
                                                         Time35s = Nothing
                                                         Time45s = Nothing
                                                         Time55s = Nothing
-                                                        TImes1 = 0
+                                                        Times1 = 0
 
                                                     End If
                                                 Next dr

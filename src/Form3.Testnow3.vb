@@ -55,7 +55,7 @@ Partial Public Class Form3
                         Dim dt4 As New DataTable
 
                         ' Year and MonthDay are joined as digits: "2023" and "0415" give 20230415,
-                        ' which compares as a date against nYear below.
+                        ' which compares as a date against nYMD below.
                         Dim pYMD As Integer = Integer.Parse(row1.Item("pYear") & row1.Item("pMonthDay"))
                         ' Field 17 sets the search window: 0 means 18 years back, otherwise the
                         ' value minus 2, never below 0. For example, pYear 2023 with "05" gives
@@ -324,12 +324,12 @@ Partial Public Class Form3
                             Dim pUMA_RACE1 As String = CStr(rows4.Item("UMA_RACE"))
                             Dim pUmaa_Race() = pUMA_RACE1.Split(","c)
                             Dim pYMD1 As String = rows4.Item("Year") & rows4.Item("MonthDay")
-                            Dim nYear As Integer = Integer.Parse(CStr(rows4.Item("Year") & rows4.Item("MonthDay")))
+                            Dim nYMD As Integer = Integer.Parse(CStr(rows4.Item("Year") & rows4.Item("MonthDay")))
                             If CheckBox1.Checked = True Then
 
                                 ' Keeps runs on or before the card date, which includes a row
                                 ' dated on the card day itself, such as the appended card row.
-                                If pYMD >= nYear Then
+                                If pYMD >= nYMD Then
 
                                     ' Rows whose field 1 is "9" are skipped entirely. They get no
                                     ' number and no interval, and t2 stays on the previous written
@@ -671,7 +671,7 @@ Partial Public Class Form3
                             pUMA_RACE1 = Nothing
                             ReDim pUmaa_Race(0)
                             pUmaa_Race = Nothing
-                            nYear = Nothing
+                            nYMD = Nothing
                         Next
                         t2 = Nothing
                         q1 = Nothing

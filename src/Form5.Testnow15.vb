@@ -144,39 +144,39 @@ Partial Public Class Form5
                                                             ' and fills it and every later slot with 9998.
                                                             ' Example: three timed finishers at 945, 947 and 949
                                                             ' with rt = 950 give "0005,0003,0001,9998,9998".
-                                                            If t5 <> 0 Then
-                                                                t12 = rt - t1
-                                                                t13 = rt - t2
-                                                                t14 = rt - t3
-                                                                t15 = rt - t4
-                                                                t16 = rt - t5
+                                                            If T5 <> 0 Then
+                                                                t12 = rt - T1
+                                                                t13 = rt - T2
+                                                                t14 = rt - T3
+                                                                t15 = rt - T4
+                                                                t16 = rt - T5
                                                             Else
-                                                                If t2 = 0 Then
-                                                                    t12 = rt - t1
+                                                                If T2 = 0 Then
+                                                                    t12 = rt - T1
                                                                     t13 = 9998
                                                                     t14 = 9998
                                                                     t15 = 9998
                                                                     t16 = 9998
 
-                                                                ElseIf t3 = 0 Then
-                                                                    t12 = rt - t1
-                                                                    t13 = rt - t2
+                                                                ElseIf T3 = 0 Then
+                                                                    t12 = rt - T1
+                                                                    t13 = rt - T2
                                                                     t14 = 9998
                                                                     t15 = 9998
                                                                     t16 = 9998
 
-                                                                ElseIf t4 = 0 Then
-                                                                    t12 = rt - t1
-                                                                    t13 = rt - t2
-                                                                    t14 = rt - t3
+                                                                ElseIf T4 = 0 Then
+                                                                    t12 = rt - T1
+                                                                    t13 = rt - T2
+                                                                    t14 = rt - T3
                                                                     t15 = 9998
                                                                     t16 = 9998
 
-                                                                ElseIf t5 = 0 Then
-                                                                    t12 = rt - t1
-                                                                    t13 = rt - t2
-                                                                    t14 = rt - t3
-                                                                    t15 = rt - t4
+                                                                ElseIf T5 = 0 Then
+                                                                    t12 = rt - T1
+                                                                    t13 = rt - T2
+                                                                    t14 = rt - T3
+                                                                    t15 = rt - T4
                                                                     t16 = 9998
 
                                                                 End If
