@@ -75,8 +75,6 @@ Partial Public Class Form3
             Dim dbPathP As String = Application.StartupPath & "\PiData.db"
 
             '出力されているデータかを調べる
-            Dim cn5 = DataGridView1.Rows.Count
-
             ' The branch order decides which checks apply: an empty grid goes to reuse or stops, a
             ' filled grid with an existing database offers reuse, and the 200-row limit is checked
             ' only when no database file exists.
@@ -255,7 +253,6 @@ Partial Public Class Form3
                                             If reader.HasRows Then
                                                 While (reader.Read())
                                                     PraBuf = reader("RACE")
-                                                    Dim tyulist As String() = PraBuf.Split(","c)
 
                                                     ' The primary key on the six key columns plus ON
                                                     ' CONFLICT DO NOTHING means duplicate grid rows or
@@ -277,9 +274,6 @@ Partial Public Class Form3
                                                     com5.Parameters.AddWithValue("@prRaceNum", reader("rRaceNum").ToString())
                                                     com5.Parameters.AddWithValue("@pRACE", PraBuf)
                                                     com5.ExecuteNonQuery()
-
-                                                    Dim ntfkey() As String
-                                                    ReDim ntfkey(0)
 
                                                     PraBuf = ""
                                                     PraBuf = Nothing

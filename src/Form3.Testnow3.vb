@@ -143,7 +143,7 @@ Partial Public Class Form3
                                 Else
                                     Dim filly1 As String = pffss(0)
                                     If IsNumeric(py) Then
-                                        Filla = Integer.Parse(CStr(py))
+                                        Filla = Integer.Parse(py)
 
                                     Else
                                         ' Each error exit sets Emes to a message naming the failed
@@ -163,7 +163,7 @@ Partial Public Class Form3
                                         Exit Sub
                                     End If
                                     If IsNumeric(filly1) Then
-                                        filly = Integer.Parse(CStr(filly1))
+                                        filly = Integer.Parse(filly1)
 
                                     Else
                                         Emes = "t3:fkeyraの数値変換エラー"
@@ -187,7 +187,7 @@ Partial Public Class Form3
                                     filly = filly - Filla
                                     Dim pbarei1 As Integer
                                     If IsNumeric(pb) Then
-                                        pbarei1 = Integer.Parse(CStr(pb))
+                                        pbarei1 = Integer.Parse(pb)
 
                                     Else
                                         Emes = "t3:pbareiの数値変換エラー"
@@ -232,8 +232,6 @@ Partial Public Class Form3
                                 drs("UMA_RACE") = pfs
                                 dt4.Rows.Add(drs)
                                 ma = Nothing
-                                Dim rb1(0) As String
-                                rb1 = Nothing
                                 py = ""
                                 py = Nothing
                                 pb = ""
@@ -298,7 +296,7 @@ Partial Public Class Form3
                         Dim py1 As String = CStr(row1.Item("pYear"))
                         Dim pYears As Integer
                         If IsNumeric(py1) Then
-                            pYears = Integer.Parse(CStr(py1))
+                            pYears = Integer.Parse(py1)
 
                         Else
                             Emes = "3:pYearの数値変換エラー"
@@ -323,7 +321,6 @@ Partial Public Class Form3
 
                             Dim pUMA_RACE1 As String = CStr(rows4.Item("UMA_RACE"))
                             Dim pUmaa_Race() = pUMA_RACE1.Split(","c)
-                            Dim pYMD1 As String = rows4.Item("Year") & rows4.Item("MonthDay")
                             Dim nYMD As Integer = Integer.Parse(CStr(rows4.Item("Year") & rows4.Item("MonthDay")))
                             If CheckBox1.Checked = True Then
 
@@ -424,7 +421,7 @@ Partial Public Class Form3
                                         Dim yyy1 As String = CStr(rows4.Item("Year"))
                                         Dim yyy As Integer
                                         If IsNumeric(yyy1) Then
-                                            yyy = Integer.Parse(CStr(yyy1))
+                                            yyy = Integer.Parse(yyy1)
 
                                         Else
                                             Emes = "3:Year2の数値変換エラー"
@@ -594,7 +591,7 @@ Partial Public Class Form3
                                     Dim yyy1 As String = CStr(rows4.Item("Year"))
                                     Dim yyy As Integer
                                     If IsNumeric(yyy1) Then
-                                        yyy = Integer.Parse(CStr(yyy1))
+                                        yyy = Integer.Parse(yyy1)
 
                                     Else
                                         Emes = "3:Year2の数値変換エラー"

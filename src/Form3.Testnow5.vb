@@ -101,7 +101,6 @@ Partial Public Class Form3
 
                         cc2.Dispose()
 
-                        Dim pYearMonthDay As String = row1("pYear") & row1("pMonthDay")
                         ' pMonthDay is read as MMDD: the first two characters are the month, the
                         ' last two the day. A value that is not numeric or not a real date throws
                         ' and ends the run in the Catch, with nothing committed.
@@ -119,8 +118,7 @@ Partial Public Class Form3
                             ' Doubling single quotes adds no commas, so field positions after
                             ' Split are the same as in the raw text.
                             If Rtex1.IndexOf("'"c) > -1 Then
-                                Dim NowRaceIfChg As String = Rtex1.Replace("'", "''")
-                                Rtex1 = NowRaceIfChg
+                                Rtex1 = Rtex1.Replace("'", "''")
                             End If
                             Dim Rsp1() As String = Rtex1.Split(","c)
 
@@ -271,18 +269,15 @@ Partial Public Class Form3
                         For Each row2 As DataRow In bb2.Rows
                             Dim Rtex1 As String = row2("pRACE")
                             If Rtex1.IndexOf("'"c) > -1 Then
-                                Dim NowRaceIfChg As String = Rtex1.Replace("'", "''")
-                                Rtex1 = NowRaceIfChg
+                                Rtex1 = Rtex1.Replace("'", "''")
                             End If
                             Dim Rtex2 As String = row2("pUMA_RACE")
                             If Rtex2.IndexOf("'"c) > -1 Then
-                                Dim NowRaceIfChg As String = Rtex2.Replace("'", "''")
-                                Rtex2 = NowRaceIfChg
+                                Rtex2 = Rtex2.Replace("'", "''")
                             End If
                             Dim Rtex3 As String = row2("UMA_RACE")
                             If Rtex3.IndexOf("'"c) > -1 Then
-                                Dim NowRaceIfChg As String = Rtex3.Replace("'", "''")
-                                Rtex3 = NowRaceIfChg
+                                Rtex3 = Rtex3.Replace("'", "''")
                             End If
                             ' In this loop Rsp2 splits UMA_RACE and Rsp4 splits RACE, the past
                             ' race's own texts. In the insert loop below, the name Rsp2 is reused
@@ -290,8 +285,7 @@ Partial Public Class Form3
                             Dim Rsp2() As String = Rtex3.Split(","c)
                             Dim Rtex4 As String = row2("RACE")
                             If Rtex4.IndexOf("'"c) > -1 Then
-                                Dim NowRaceIfChg As String = Rtex4.Replace("'", "''")
-                                Rtex4 = NowRaceIfChg
+                                Rtex4 = Rtex4.Replace("'", "''")
                             End If
                             Dim Rsp4() As String = Rtex4.Split(","c)
 
@@ -307,12 +301,6 @@ Partial Public Class Form3
                             If DateTime.Compare(dt, d2st) > 0 Then
                                 'DateTime変数 > DateTime比較値
                                 aaa += 1
-
-                                Dim td As New TimeSpan
-                                td = dt - d2st
-                                Dim Days As Integer = td.Days
-                                Dim Interval As String = Days.ToString("0000")
-                                td = Nothing
 
                                 ' Field 38 is the abnormality code checked below. Field 65 is the time
                                 ' difference code, where +000 to +003 feed the d0 to d3 series.

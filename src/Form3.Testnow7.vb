@@ -171,7 +171,6 @@ Partial Public Class Form3
                     RACE = RACE.Replace("'", "''")
                 End If
                 Dim mRACE() As String = RACE.Split(","c)
-                Dim Hinshu_code As String = ""
                 ' The code is the second character of field 25 after trailing spaces are trimmed.
                 ' An unknown value becomes "er" instead of stopping the run.
                 Dim Ubakei As String = Microsoft.VisualBasic.Mid(mRACE(25).TrimEnd(), 2, 1)

@@ -66,7 +66,6 @@ Partial Public Class Form5
                         End If
 
                         Dim sYear As Integer = pkansan - pBlo
-                        Dim lYear As Integer = sYear + 19
 
                         Dim dt2 = New DataTable()
                         Using connection2 = New SQLiteConnection("Data Source=JVData.db")

@@ -233,11 +233,6 @@ Partial Public Class Form5
                                 ' first, and it is what goes into slots. It advances before the
                                 ' field-38 test, so excluded runs still use up a number.
                                 RaceCnt += 1
-                                Dim Ssb3 As TimeSpan
-                                Ssb3 = New TimeSpan
-                                Ssb3 = MyUmaDate - Ssb2
-                                Ssb3.Days.ToString("0000")
-                                Ssb3 = New TimeSpan
                                 Dim MyIjyoCD As String = MyUmaAllBun3(38)
                                 Dim MyTimeDiff As String = MyUmaAllBun3(65)
                                 ' The odds field is read with a decimal point inserted after its

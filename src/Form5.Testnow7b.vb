@@ -663,7 +663,6 @@ Partial Public Class Form5
                 ' spare column. Only column 0 is filled, and the array is reused for every column.
                 Dim dataArr(pDT.Rows.Count, 1) As Object
                 Dim stRow As Integer = 1
-                Dim stCol As Integer = 1
                 ' Each column is written with one range assignment: the header goes in row 1 and
                 ' the data from row 2 down.
                 For j As Integer = 1 To pDT.Columns.Count

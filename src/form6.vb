@@ -119,7 +119,7 @@ Public Class Form6
                 connection.Open()
                 ' COUNT(*) comes back as a 64-bit value. Convert.ToInt32 throws an
                 ' OverflowException above Int32.MaxValue.
-                Return CInt(Convert.ToInt32(command.ExecuteScalar()))
+                Return Convert.ToInt32(command.ExecuteScalar())
             End Using
         End Using
     End Function
